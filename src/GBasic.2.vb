@@ -175,6 +175,13 @@ Public Module GDeclaration
         EDBDTSQLServer
     End Enum
 
+    ''' <summary>
+    ''' Message domains of the classes whose errors use their own code lists.
+    ''' </summary>
+    Public Enum Error_Class
+        EGDBErrors = EGBDomain.EGBDGMDBDAO
+    End Enum
+
     Public Enum EErrorLevel
         EELFATAL
         EELWarning

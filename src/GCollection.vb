@@ -22,7 +22,11 @@ Public Class GCollection
     End Sub
 
     Public Function CloneTo(ByRef List As GCollection)
-
+        ' A new collection holding the same items under the same keys.
+        List = New GCollection
+        For Each Item As GColItem In Me.List
+            List.Add(Item)
+        Next
     End Function
 
     Public Function IsEqualTo(ByRef List2 As GCollection) As Boolean

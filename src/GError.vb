@@ -11,6 +11,25 @@ Public Class GError
     Public Info As String
     Public MoreDetails As String
 
+    Public Enum EDatabaseMessage
+        EDatabase = GDeclaration.EGBDomain.EGBDGMDB
+    End Enum
+
+    ''' <summary>
+    ''' Codes of the database domain, also passed as ErrNumber: IsDuplicateKeyError reads 3 and
+    ''' IsForeignKeyViolationError 4 or 5. GMDBAbstractAdo's own codes 0, 7, 10 and 14 share the
+    ''' domain.
+    ''' </summary>
+    Public Enum EDatabase
+        EDB_ERROR_OTHER = 1
+        EDB_WARNING_TABLE_NOT_FOUND = 2
+        EDB_WARNING_INDEX_EXISTS = 3
+        EDB_WARNING_RELATED_RECORDS = 4
+        EDB_WARNING_CONSTRAINT_ERROR = 5
+        EDB_WARNING_DEADLOCK_QUERY = 6
+        EDB_WARNING_QUERY_CANCELED = 8
+    End Enum
+
     Private mvarErrNumber As Integer
     Private mvarLevel As GDeclaration.EErrorLevel
     Private mvarMessage As GMessage
@@ -74,7 +93,7 @@ Public Class GError
     ''' </summary>
     Public Sub Init(ByRef MM As GMMessage, ByVal lDomain As Integer, ByVal lCode As Integer,
                     ByVal lLevel As GDeclaration.EErrorLevel, ByVal lClass As String, ByVal lMethod As String,
-                    ByVal lInfo As String, Optional ByVal ErrDescription As String = "",
+                    Optional ByVal lInfo As String = "", Optional ByVal ErrDescription As String = "",
                     Optional ByVal ErrNumber As Integer = 0, Optional ByVal lMoreDetails As String = "")
         mvarLevel = lLevel
         [Class] = lClass

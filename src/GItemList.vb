@@ -48,14 +48,14 @@ Public Class GItemList
   ''' Shows the code padded to 5 characters. WhereClause is inserted verbatim between the table name
   ''' and ORDER BY, so it must be empty or a complete WHERE clause.
   ''' </summary>
-  Public Shared Function MakeDefaultListCodeAndCompany(MDB As GMDB, bDisplayCompanyCode As Boolean,
+  Public Shared Function MakeDefaultListCodeAndCompany(MDB As GMDBAbstractAdo, bDisplayCompanyCode As Boolean,
                                                    TableName As String, WhereClause As String) As GItemList
     Return MakeListCodeAndCompany(MDB, True, bDisplayCompanyCode,
                                   "SELECT Code, CompanyCode, Label FROM " & TableName & " " & WhereClause &
                                   " ORDER BY " & "Code, CompanyCode", "Code", "CompanyCode", "Label", True, 5)
   End Function
 
-  Public Shared Function MakeDefaultListCodeAndCompany(MDB As GMDB, bDisplayCompanyCode As Boolean,
+  Public Shared Function MakeDefaultListCodeAndCompany(MDB As GMDBAbstractAdo, bDisplayCompanyCode As Boolean,
                                                    TableName As String, WhereClause As String, DisplayCode As Boolean,
                                                    CodeLength As Integer) As GItemList
     Return MakeListCodeAndCompany(MDB, True, bDisplayCompanyCode,
@@ -68,14 +68,14 @@ Public Class GItemList
   ''' Shows the code padded to 5 characters. The query must return rows in the order given by
   ''' IsSortedByCodeAndCompanyCode.
   ''' </summary>
-  Public Shared Function MakeListCodeAndCompany(MDB As GMDB, IsSortedByCodeAndCompanyCode As Boolean,
+  Public Shared Function MakeListCodeAndCompany(MDB As GMDBAbstractAdo, IsSortedByCodeAndCompanyCode As Boolean,
                                             bDisplayCompanyCode As Boolean, query As String, CodeField As String,
                                             CompanyCodeField As String, LabelField As String) As GItemList
     Return MakeListCodeAndCompany(MDB, IsSortedByCodeAndCompanyCode, bDisplayCompanyCode, query, CodeField,
                                   CompanyCodeField, LabelField, True, 5)
   End Function
 
-  Public Shared Function MakeListCodeAndCompany(MDB As GMDB, IsSortedByCodeAndCompanyCode As Boolean,
+  Public Shared Function MakeListCodeAndCompany(MDB As GMDBAbstractAdo, IsSortedByCodeAndCompanyCode As Boolean,
                                             bDisplayCompanyCode As Boolean, query As String, CodeField As String,
                                             CompanyCodeField As String, LabelField As String, displayCode As Boolean,
                                             CodeLength As Integer) As GItemList
@@ -112,7 +112,7 @@ Public Class GItemList
     Return NewItemList
   End Function
 
-  Public Shared Function MakeListCodeOnly(MDB As GMDB, query As String, CodeField As String,
+  Public Shared Function MakeListCodeOnly(MDB As GMDBAbstractAdo, query As String, CodeField As String,
                                           LabelField As String, CodeLength As Integer) As GItemList
     Dim hRs As IDataReader = Nothing
     ' Suffix is Nothing for every item, so a binary search compares codes only. The query must be
