@@ -751,10 +751,11 @@ Public Class GConfig
     Private Function FindSectionDirect(ByVal st As String, ByVal Section As String, ByRef Value As String, ByRef pstart As Integer, ByRef pnext As Integer) As EFINDKEY
         Dim [rem] As String = String.Empty
         Dim tit As String = "[" & Section & "]"
-        ' Positions here come from String.IndexOf and are 0-based, unlike in FindKeyDirect. The
+        ' Positions here come from String.IndexOf and are 0-based, unlike in FindKeyDirect: pstart
+        ' is the header's "[" and pnext the next header's "[" (or the length of the text). The
         ' header is matched as the exact text "[Section]" anywhere in the file.
         pstart = st.IndexOf(tit)
-        If pstart > 0 Then
+        If pstart >= 0 Then
             [rem] = st.Substring(pstart + 1)
         Else
             Return EFINDKEY.EFK_SECTION_NOT_FOUND
@@ -762,8 +763,8 @@ Public Class GConfig
 
         pnext = [rem].IndexOf("["c)
         If pnext > 0 Then
-            Value = st.Substring(pstart, pnext)
-            pnext = pstart + pnext
+            pnext = pstart + 1 + pnext
+            Value = st.Substring(pstart, pnext - pstart)
             Return EFINDKEY.EFK_OK
         Else
             Value = st.Substring(pstart)
@@ -791,7 +792,8 @@ Public Class GConfig
             End If
             r = Me.FindSectionDirect(s, Section, s1, pstart, pnext)
             If r = EFINDKEY.EFK_OK Then
-                s1 = Microsoft.VisualBasic.Left(s, pstart - 1) & Microsoft.VisualBasic.Mid(s, pnext)
+                ' The 0-based positions keep the text before pstart and from pnext on.
+                s1 = Microsoft.VisualBasic.Left(s, pstart) & Microsoft.VisualBasic.Mid(s, pnext + 1)
             Else
                 ' If the section is not found, nothing is written and the result is still True.
                 Return True

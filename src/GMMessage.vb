@@ -20,7 +20,7 @@ Public Class GMMessage
     ''' A new GMessage each call, so its text may be changed; an unknown code gives an empty text.
     ''' </summary>
     Public Function FindMessageObject(ByVal Domain As Integer, ByVal Code As Integer, ByVal Language As String) As GMessage
-        Dim texts As Dictionary(Of String, String)
+        Dim texts As Dictionary(Of String, String) = Nothing
         SyncLock _languages
             If Not _languages.TryGetValue(Language, texts) Then
                 Dim folder As String = IO.Path.GetDirectoryName(New Uri(GetType(GMMessage).Assembly.CodeBase).LocalPath)
@@ -28,8 +28,8 @@ Public Class GMMessage
                 _languages(Language) = texts
             End If
         End SyncLock
-        Dim text As String = ""
+        Dim text As String = Nothing
         texts.TryGetValue(Domain & "." & Code, text)
-        Return New GMessage(Domain, Code, text)
+        Return New GMessage(Domain, Code, If(text, ""))
     End Function
 End Class

@@ -32,7 +32,7 @@ Public Class GTicketCodeUsage
         ' Code "ABC", Usage 12, and "ABC7" gives "ABC", 7.
         If (Short.TryParse(Microsoft.VisualBasic.Right(CodeUsage.Trim, 2), Usage)) AndAlso _
            (CodeUsage IsNot Nothing AndAlso CodeUsage.Length >= 2) Then
-            Me.Code = CodeUsage.Substring(0, CodeUsage.Trim.Length - 2)
+            Me.Code = CodeUsage.Trim.Substring(0, CodeUsage.Trim.Length - 2)
         ElseIf (Short.TryParse(Microsoft.VisualBasic.Right(CodeUsage.Trim, 1), Usage) AndAlso _
                 CodeUsage IsNot Nothing AndAlso CodeUsage.Length >= 1) Then
             Me.Code = CodeUsage.Trim.Substring(0, CodeUsage.Trim.Length - 1)

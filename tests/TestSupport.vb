@@ -2,7 +2,8 @@
 
 ''' <summary>
 ''' What every test starts from: the shared GGBasic as a caller gets it, in French, and a new
-''' folder of its own under the temp folder, named with backslashes (MONO_IOMAP=all).
+''' folder of its own under the temp folder, named with backslashes (MONO_IOMAP=all), in the
+''' invariant culture.
 ''' </summary>
 Public MustInherit Class GBasicTest
     Implements IDisposable
@@ -14,6 +15,7 @@ Public MustInherit Class GBasicTest
     Protected ReadOnly Folder As String
 
     Protected Sub New()
+        Threading.Thread.CurrentThread.CurrentCulture = Globalization.CultureInfo.InvariantCulture
         Folder = (Path.GetTempPath() & "gbasic-tests/" & Guid.NewGuid().ToString("N")).Replace("/", "\")
         Directory.CreateDirectory(Folder)
         GB.Language = ""
