@@ -3,7 +3,7 @@
 ''' <summary>
 ''' What every test starts from: the shared GGBasic as a caller gets it, in French, and a new
 ''' folder of its own under the temp folder, named with backslashes (MONO_IOMAP=all), in the
-''' invariant culture.
+''' invariant culture, with GB.Config in direct mode on a file of its own.
 ''' </summary>
 Public MustInherit Class GBasicTest
     Implements IDisposable
@@ -23,6 +23,7 @@ Public MustInherit Class GBasicTest
         GB.Temp = Folder & "\Temp"
         GB.GLocalPath = Folder
         GB.ActiveSeasonCode = ""
+        GB.Config = New GConfig(Folder & "\GBasic.ini", True)
     End Sub
 
     ''' <summary>
