@@ -115,7 +115,8 @@ ErrorHandler:
     Dim section As String
     Dim RetCode As Short
     Dim IsOk As Boolean
-    Dim Config As New GConfig
+    ' The season file is read in the mode the caller chose for GBI.Config.
+    Dim Config As New GConfig With {.bUseOpenFile = GBI.Config.bUseOpenFile}
 
     UnZIPInTemp = True
     ' Temp is emptied first so files from an earlier restore cannot be mixed in.
