@@ -84,27 +84,29 @@ Public Class GGBasic
     ''' True when the file exists and can be opened for reading; else Error tells which file.
     ''' </summary>
     Public Function FileIsAccessible(ByVal Path As String, Optional ByVal withTimeOut As Boolean = False) As Boolean
-        FileIsAccessible = KeepTrying(Function()
-                                          Using f As New FileStream(Path, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
-                                          End Using
-                                          Return True
-                                      End Function, withTimeOut)
-        If Not FileIsAccessible Then
-            [Error].Init(MMessage, GDeclaration.EGBDomain.EGBDGGBasic, ELabel.EFileNotAccessible, GDeclaration.EErrorLevel.EELWarning, "GGBasic", "FileIsAccessible", Path)
-        End If
+        Return Reported(KeepTrying(Function()
+                                       Using f As New FileStream(Path, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
+                                       End Using
+                                       Return True
+                                   End Function, withTimeOut), ELabel.EFileNotAccessible, "FileIsAccessible", Path)
     End Function
 
     ''' <summary>
     ''' True when the folder exists and its content can be listed; else Error tells which folder.
     ''' </summary>
     Public Function DirIsAccessible(ByVal Path As String, Optional ByVal withTimeOut As Boolean = False) As Boolean
-        DirIsAccessible = KeepTrying(Function()
-                                         Directory.GetFileSystemEntries(Path)
-                                         Return True
-                                     End Function, withTimeOut)
-        If Not DirIsAccessible Then
-            [Error].Init(MMessage, GDeclaration.EGBDomain.EGBDGGBasic, ELabel.EDirNotAccessible, GDeclaration.EErrorLevel.EELWarning, "GGBasic", "DirIsAccessible", Path)
-        End If
+        Return Reported(KeepTrying(Function()
+                                       Directory.GetFileSystemEntries(Path)
+                                       Return True
+                                   End Function, withTimeOut), ELabel.EDirNotAccessible, "DirIsAccessible", Path)
+    End Function
+
+    ''' <summary>
+    ''' Fills Error with the label and the path when ok is False; returns ok.
+    ''' </summary>
+    Private Function Reported(ByVal ok As Boolean, ByVal label As ELabel, ByVal method As String, ByVal path As String) As Boolean
+        If Not ok Then [Error].Init(MMessage, GDeclaration.EGBDomain.EGBDGGBasic, label, GDeclaration.EErrorLevel.EELWarning, "GGBasic", method, path)
+        Return ok
     End Function
 
     Public Function ExistDirectory(ByVal Path As String, Optional ByVal withTimeOut As Boolean = False) As Boolean

@@ -11,7 +11,47 @@ Imports System.Text.RegularExpressions
 
 Namespace DZACTXLib
 
+    ''' <summary>
+    ''' What both controls share: setting ActionDZ runs the action (0 is none) and leaves its result
+    ''' in ErrorCode; an error raises the message callback when MessageCallbackFlag is set and not
+    ''' AllQuiet.
+    ''' </summary>
+    Public MustInherit Class DynaZipControl
+        Public Property AllQuiet As Boolean
+        Public Property BackgroundProcessFlag As Boolean
+        Public Property ConvertLFtoCRLFFlag As Boolean
+        Public Property DiagnosticFlag As Boolean
+        Public Property ErrorCode As Integer
+        Public Property ExtProgTitle As String = ""
+        Public Property MajorStatusFlag As Boolean
+        Public Property MessageCallbackFlag As Boolean
+        Public Property MinorStatusFlag As Boolean
+        Public Property NoDirectoryNamesFlag As Boolean
+        Public Property QuietFlag As Boolean
+        Public Property RecurseFlag As Boolean
+        Public Property RenameCallbackFlag As Boolean
+
+        Private _action As Integer
+
+        Public Property ActionDZ As Integer
+            Get
+                Return _action
+            End Get
+            Set(ByVal value As Integer)
+                _action = value
+                If value = 0 Then Return
+                ErrorCode = Run(value)
+                If ErrorCode <> 0 And MessageCallbackFlag And Not AllQuiet Then OnError(ErrorCode)
+            End Set
+        End Property
+
+        Protected MustOverride Function Run(ByVal action As Integer) As Integer
+        Protected MustOverride Sub OnError(ByVal code As Integer)
+    End Class
+
     Public Class dzactxctrl
+        Inherits DynaZipControl
+
         Public Event ZipMessageCallback(ByRef MsgID As Integer, ByRef mbType As Integer, ByRef p1 As Integer, ByRef p2 As Integer, ByRef sz1 As String, ByRef sz2 As String, ByRef rc As Integer)
         Public Event ZipRenameCallback(ByRef ItemName As String, ByRef iDate As Integer, ByRef iTime As Integer, ByRef lAttrib As Integer, ByRef OrigItemName As String, ByRef rc As Integer)
 
@@ -22,22 +62,16 @@ Namespace DZACTXLib
 
         Public Property AddCommentFlag As Boolean
         Public Property AfterDateFlag As Boolean
-        Public Property AllQuiet As Boolean
-        Public Property BackgroundProcessFlag As Boolean
         Public Property Comment As String = ""
         Public Property CompressionFactor As Integer = 5
-        Public Property ConvertLFtoCRLFFlag As Boolean
         Public Property [Date] As String = ""
         Public Property DeleteOriginalFlag As Boolean
-        Public Property DiagnosticFlag As Boolean
         Public Property DontCompressTheseSuffixesFlag As Boolean
         Public Property DosifyFlag As Boolean
         Public Property EncryptCode As String = ""
         Public Property EncryptFlag As Boolean
-        Public Property ErrorCode As Integer
         Public Property ExcludeFollowing As String = ""
         Public Property ExcludeFollowingFlag As Boolean
-        Public Property ExtProgTitle As String = ""
         Public Property FixFlag As Boolean
         Public Property FixHarderFlag As Boolean
         Public Property GrowExistingFlag As Boolean
@@ -46,39 +80,23 @@ Namespace DZACTXLib
         Public Property IncludeSysandHiddenFlag As Boolean
         Public Property IncludeVolumeFlag As Boolean
         Public Property ItemList As String = ""
-        Public Property MajorStatusFlag As Boolean
-        Public Property MessageCallbackFlag As Boolean
-        Public Property MinorStatusFlag As Boolean
         Public Property MultiVolumeControl As Integer
         Public Property NoDirectoryEntriesFlag As Boolean
-        Public Property NoDirectoryNamesFlag As Boolean
         Public Property OldAsLatestFlag As Boolean
         Public Property PathForTempFlag As Boolean
-        Public Property QuietFlag As Boolean
-        Public Property RecurseFlag As Boolean
-        Public Property RenameCallbackFlag As Boolean
         Public Property StoreSuffixes As String = ""
         Public Property TempPath As String = ""
         Public Property ZIPFile As String = ""
         Public Property ZIPString As String = ""
         Public Property ZipSubOptions As Integer
 
-        Private _action As Integer
+        Protected Overrides Function Run(ByVal action As Integer) As Integer
+            Return If(action = ZIP_ADD, Add(), 0)
+        End Function
 
-        Public Property ActionDZ As Integer
-            Get
-                Return _action
-            End Get
-            Set(ByVal value As Integer)
-                _action = value
-                If value = ZIP_ADD Then
-                    ErrorCode = Add()
-                    If ErrorCode <> 0 And MessageCallbackFlag And Not AllQuiet Then
-                        RaiseEvent ZipMessageCallback(13, 0, 256 + ErrorCode, 0, "", "", 0)
-                    End If
-                End If
-            End Set
-        End Property
+        Protected Overrides Sub OnError(ByVal code As Integer)
+            RaiseEvent ZipMessageCallback(13, 0, 256 + code, 0, "", "", 0)
+        End Sub
 
         ''' <summary>
         ''' Each item names a file, a folder or a wildcard pattern. Entries are named relative to the
@@ -205,6 +223,8 @@ End Namespace
 Namespace DUZACTXLib
 
     Public Class duzactxctrl
+        Inherits DZACTXLib.DynaZipControl
+
         Public Event UnZipMessageCallback(ByRef MsgID As Integer, ByRef mbType As Integer, ByRef p1 As Integer, ByRef p2 As Integer, ByRef sz1 As String, ByRef sz2 As String, ByRef rc As Integer)
         Public Event UnZipRenameCallback(ByRef ItemName As String, ByRef iDate As Integer, ByRef iTime As Integer, ByRef lAttrib As Integer, ByRef OrigItemName As String, ByRef rc As Integer)
 
@@ -216,26 +236,13 @@ Namespace DUZACTXLib
         Private Const UE_OUTPUT As Integer = 28
         Private Const UE_OPEN As Integer = 29
 
-        Public Property AllQuiet As Boolean
-        Public Property BackgroundProcessFlag As Boolean
-        Public Property ConvertLFtoCRLFFlag As Boolean
         Public Property DecryptCode As String = ""
         Public Property DecryptFlag As Boolean
         Public Property Destination As String = ""
-        Public Property DiagnosticFlag As Boolean
-        Public Property ErrorCode As Integer
-        Public Property ExtProgTitle As String = ""
         Public Property Filespec As String = ""
         Public Property FreshenFlag As Boolean
-        Public Property MajorStatusFlag As Boolean
-        Public Property MessageCallbackFlag As Boolean
-        Public Property MinorStatusFlag As Boolean
         Public Property NoDirectoryItemsFlag As Boolean
-        Public Property NoDirectoryNamesFlag As Boolean
         Public Property OverwriteFlag As Boolean
-        Public Property QuietFlag As Boolean
-        Public Property RecurseFlag As Boolean
-        Public Property RenameCallbackFlag As Boolean
         Public Property ReturnCount As Integer
         Public Property ReturnString As String = ""
         Public Property TestFlag As Boolean
@@ -255,23 +262,11 @@ Namespace DUZACTXLib
         Public Property zi_index As Integer
         Public Property zi_oSize As Integer
 
-        Private _action As Integer
+        Protected Overrides Sub OnError(ByVal code As Integer)
+            RaiseEvent UnZipMessageCallback(13, 0, 15 + code, 0, "", "", 0)
+        End Sub
 
-        Public Property ActionDZ As Integer
-            Get
-                Return _action
-            End Get
-            Set(ByVal value As Integer)
-                _action = value
-                If value = 0 Then Return
-                ErrorCode = Run(value)
-                If ErrorCode <> 0 And MessageCallbackFlag And Not AllQuiet Then
-                    RaiseEvent UnZipMessageCallback(13, 0, 15 + ErrorCode, 0, "", "", 0)
-                End If
-            End Set
-        End Property
-
-        Private Function Run(ByVal action As Integer) As Integer
+        Protected Overrides Function Run(ByVal action As Integer) As Integer
             If Not File.Exists(ZipFile) Then Return UE_OPEN
             Dim comment As String = DZACTXLib.Archive.ReadComment(ZipFile)
             If comment Is Nothing Then Return UE_STRUCT

@@ -66,7 +66,7 @@ Namespace Microsoft.VisualBasic.Compatibility.VB6
                         n = 1
                     Case "d"c
                         n = Math.Min(n, 6)
-                        sb.Append(Choose(n, value.Day.ToString(), value.Day.ToString("00"), dtf.GetAbbreviatedDayName(value.DayOfWeek),
+                        sb.Append(Choose(n, Digits(value.Day, n), Digits(value.Day, n), dtf.GetAbbreviatedDayName(value.DayOfWeek),
                                          dtf.GetDayName(value.DayOfWeek), value.ToString(dtf.ShortDatePattern), value.ToString(dtf.LongDatePattern)))
                         afterHour = False
                     Case "w"c
@@ -75,15 +75,15 @@ Namespace Microsoft.VisualBasic.Compatibility.VB6
                         afterHour = False
                     Case "m"c
                         If afterHour And n <= 2 Then
-                            sb.Append(If(n = 1, value.Minute.ToString(), value.Minute.ToString("00")))
+                            sb.Append(Digits(value.Minute, n))
                         Else
                             n = Math.Min(n, 4)
-                            sb.Append(Choose(n, value.Month.ToString(), value.Month.ToString("00"), dtf.GetAbbreviatedMonthName(value.Month), dtf.GetMonthName(value.Month)))
+                            sb.Append(Choose(n, Digits(value.Month, n), Digits(value.Month, n), dtf.GetAbbreviatedMonthName(value.Month), dtf.GetMonthName(value.Month)))
                         End If
                         afterHour = False
                     Case "n"c
                         n = Math.Min(n, 2)
-                        sb.Append(If(n = 1, value.Minute.ToString(), value.Minute.ToString("00")))
+                        sb.Append(Digits(value.Minute, n))
                         afterHour = False
                     Case "q"c
                         n = 1
@@ -94,7 +94,7 @@ Namespace Microsoft.VisualBasic.Compatibility.VB6
                             sb.Append(value.Year.ToString("0000"))
                         ElseIf n >= 2 Then
                             n = 2
-                            sb.Append((value.Year Mod 100).ToString("00"))
+                            sb.Append(Digits(value.Year Mod 100, 2))
                         Else
                             sb.Append(value.DayOfYear)
                         End If
@@ -103,11 +103,11 @@ Namespace Microsoft.VisualBasic.Compatibility.VB6
                         n = Math.Min(n, 2)
                         Dim hour As Integer = value.Hour
                         If twelveHours Then hour = If(hour Mod 12 = 0, 12, hour Mod 12)
-                        sb.Append(If(n = 1, hour.ToString(), hour.ToString("00")))
+                        sb.Append(Digits(hour, n))
                         afterHour = True
                     Case "s"c
                         n = Math.Min(n, 2)
-                        sb.Append(If(n = 1, value.Second.ToString(), value.Second.ToString("00")))
+                        sb.Append(Digits(value.Second, n))
                         afterHour = False
                     Case "t"c
                         If n >= 5 Then
@@ -126,6 +126,13 @@ Namespace Microsoft.VisualBasic.Compatibility.VB6
                 i += n
             Loop
             Return sb.ToString()
+        End Function
+
+        ''' <summary>
+        ''' One code letter gives the number as it is, two give at least two digits.
+        ''' </summary>
+        Private Function Digits(ByVal value As Integer, ByVal n As Integer) As String
+            Return value.ToString(If(n = 1, "0", "00"))
         End Function
     End Module
 
