@@ -40,4 +40,10 @@ Public Class SystemTests
     Public Sub DongleCheckDoesNotPassWithoutTheKey()
         Assert.Throws(Of DllNotFoundException)(Function() New GDongle().CheckDongle(1, False))
     End Sub
+
+    <Fact>
+    Public Sub HtmlHelpNeedsWindows()
+        Dim help As New GMHelp With {.FileName = Folder & "\help.chm"}
+        Assert.Throws(Of DllNotFoundException)(Sub() help.Display(0))
+    End Sub
 End Class
