@@ -199,9 +199,8 @@ Namespace DAO
             _db = db
         End Sub
 
-        Private Function Links() As DataTable
-            _db.Run("CREATE TABLE IF NOT EXISTS MSysLinks(Name TEXT PRIMARY KEY, Connect TEXT, SourceTableName TEXT)")
-            Return _db.Query("SELECT Name, Connect, SourceTableName FROM MSysLinks")
+        Private Function HasLinks() As Boolean
+            Return _db.Query("SELECT name FROM sqlite_master WHERE type='table' AND name='MSysLinks'").Rows.Count > 0
         End Function
 
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
@@ -209,21 +208,21 @@ Namespace DAO
             For Each row As DataRow In _db.Query("SELECT name FROM sqlite_master WHERE type='table' AND name NOT LIKE 'sqlite%' AND name NOT LIKE 'MSys%'").Rows
                 defs.Add(New TableDef With {.Name = CStr(row(0))})
             Next
-            For Each row As DataRow In Links().Rows
+            If Not HasLinks() Then Return defs.GetEnumerator()
+            For Each row As DataRow In _db.Query("SELECT Name, Connect, SourceTableName FROM MSysLinks").Rows
                 defs.Add(New TableDef With {.Name = CStr(row(0)), .Connect = CStr(row(1)), .SourceTableName = CStr(row(2))})
             Next
             Return defs.GetEnumerator()
         End Function
 
         Public Sub Append(ByVal td As TableDef)
-            Links()
+            _db.Run("CREATE TABLE IF NOT EXISTS MSysLinks(Name TEXT PRIMARY KEY, Connect TEXT, SourceTableName TEXT)")
             _db.Run("INSERT INTO MSysLinks(Name, Connect, SourceTableName) VALUES (@n, @c, @s)",
                     New SqliteParameter("@n", td.Name), New SqliteParameter("@c", td.Connect), New SqliteParameter("@s", td.SourceTableName))
         End Sub
 
         Public Sub Delete(ByVal Name As String)
-            Links()
-            If _db.Run("DELETE FROM MSysLinks WHERE Name=@n", New SqliteParameter("@n", Name)) = 0 Then
+            If Not HasLinks() OrElse _db.Run("DELETE FROM MSysLinks WHERE Name=@n", New SqliteParameter("@n", Name)) = 0 Then
                 _db.Run("DROP TABLE [" & Name.Replace("]", "]]") & "]")
             End If
         End Sub
