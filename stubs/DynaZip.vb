@@ -268,23 +268,18 @@ Namespace DUZACTXLib
 
         Protected Overrides Function Run(ByVal action As Integer) As Integer
             If Not File.Exists(ZipFile) Then Return UE_OPEN
-            Dim comment As String = DZACTXLib.Archive.ReadComment(ZipFile)
-            If comment Is Nothing Then Return UE_STRUCT
-            Select Case action
-                Case UNZIP_GETCOMMENTSIZE
-                    ReturnCount = comment.Length
-                    Return 0
-                Case UNZIP_GETCOMMENT
-                    ReturnString = Left(comment, UnZIPStringSize)
-                    Return 0
-            End Select
             Try
                 Using zip As ZipArchive = Compression.ZipFile.OpenRead(ZipFile)
-                    If action = UNZIP_COUNTALLZIPMEMBERS Then
-                        ReturnCount = zip.Entries.Count
-                    ElseIf action = UNZIP_EXTRACT Then
-                        Return Extract(zip)
-                    End If
+                    Select Case action
+                        Case UNZIP_COUNTALLZIPMEMBERS
+                            ReturnCount = zip.Entries.Count
+                        Case UNZIP_EXTRACT
+                            Return Extract(zip)
+                        Case UNZIP_GETCOMMENTSIZE
+                            ReturnCount = DZACTXLib.Archive.ReadComment(ZipFile).Length
+                        Case UNZIP_GETCOMMENT
+                            ReturnString = Left(DZACTXLib.Archive.ReadComment(ZipFile), UnZIPStringSize)
+                    End Select
                 End Using
             Catch ex As InvalidDataException
                 Return UE_STRUCT

@@ -81,9 +81,9 @@ Namespace Microsoft.VisualBasic.Compatibility.VB6
                             sb.Append(Choose(n, Digits(value.Month, n), Digits(value.Month, n), dtf.GetAbbreviatedMonthName(value.Month), dtf.GetMonthName(value.Month)))
                         End If
                         afterHour = False
-                    Case "n"c
+                    Case "n"c, "s"c
                         n = Math.Min(n, 2)
-                        sb.Append(Digits(value.Minute, n))
+                        sb.Append(Digits(If(Char.ToLower(ch) = "n"c, value.Minute, value.Second), n))
                         afterHour = False
                     Case "q"c
                         n = 1
@@ -105,10 +105,6 @@ Namespace Microsoft.VisualBasic.Compatibility.VB6
                         If twelveHours Then hour = If(hour Mod 12 = 0, 12, hour Mod 12)
                         sb.Append(Digits(hour, n))
                         afterHour = True
-                    Case "s"c
-                        n = Math.Min(n, 2)
-                        sb.Append(Digits(value.Second, n))
-                        afterHour = False
                     Case "t"c
                         If n >= 5 Then
                             n = 5
