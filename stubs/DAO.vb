@@ -36,7 +36,6 @@ Namespace DAO
             Using db As Database = _workspace.OpenDatabase(SrcName, True, False, "MS Access;PWD=" & Database.StoredPassword(SrcName))
                 db.Run("VACUUM INTO @dst", New SqliteParameter("@dst", Path.GetFullPath(DstName)))
             End Using
-            _workspace.Forget()
         End Sub
     End Class
 
@@ -53,7 +52,7 @@ Namespace DAO
                 Err.Raise(3031, "DAO.Workspace", "Not a valid password.")
             End If
             Dim db As New Database(Name, [ReadOnly])
-            _databases.RemoveAll(Function(d) d.IsClosed)
+            Forget()
             _databases.Add(db)
             Return db
         End Function
