@@ -82,5 +82,6 @@ Public Class GBBoolean
 
     Public Overloads Function SQLToVB(ByVal SQLValue As Object, ByVal BaseType As EDBDriverType) As Boolean
         Value = ConvertFromSQL(SQLValue)
+        SQLToVB = Value
     End Function
 End Class

@@ -1013,7 +1013,9 @@ Public Class GConfig
         End If
 
 
-        ' In append mode, the header and lines go after the current end of the file.
+        ' The old section is removed first, as the Windows API mode replaces its keys; in append
+        ' mode, the header and lines then go after the current end of the file.
+        If Not Me.DeleteSectionDirect(Section) Then Return False
         Try
             ' MVSWITCH STREAMWRITER
             stwriter = New System.IO.StreamWriter(Me.mvarName, True, _cMyEncoding)

@@ -57,7 +57,7 @@ Public Class GKeyboardKey
       "@ ## " &
       "LowerThan ## " &
       "GreaterThan ## " &
-      ".  ## " &
+      ". ## " &
       ", ## " &
       "? ## " &
       "! ## " &

@@ -98,7 +98,8 @@ L0:
             DAODBEngine_definst.Workspaces(0).CommitTrans()
         Catch ex As Exception
             OnTraceError(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, "", Started)
-            CommitTransaction = True
+            GGlobal.GBI.Error.Init(GGlobal.MMessage, Error_Class.EGDBErrors, Error_Renamed.ECommitFailed, EErrorLevel.EELFATAL, "GMDBDAO", System.Reflection.MethodBase.GetCurrentMethod.Name, Base.Name, ex.Message, 0, "")
+            CommitTransaction = False
             Exit Function
         End Try
         CommitTransaction = True

@@ -30,11 +30,11 @@ Public Class GTicketCodeUsage
         Me.CompanyCode = CompanyCode
         ' The last two characters are tried as usage first, then only the last one: "ABC12" gives
         ' Code "ABC", Usage 12, and "ABC7" gives "ABC", 7.
-        If (Short.TryParse(Microsoft.VisualBasic.Right(CodeUsage.Trim, 2), Usage)) AndAlso _
-           (CodeUsage IsNot Nothing AndAlso CodeUsage.Length >= 2) Then
+        If (CodeUsage IsNot Nothing AndAlso CodeUsage.Length >= 2) AndAlso _
+           (Short.TryParse(Microsoft.VisualBasic.Right(CodeUsage.Trim, 2), Usage)) Then
             Me.Code = CodeUsage.Trim.Substring(0, CodeUsage.Trim.Length - 2)
-        ElseIf (Short.TryParse(Microsoft.VisualBasic.Right(CodeUsage.Trim, 1), Usage) AndAlso _
-                CodeUsage IsNot Nothing AndAlso CodeUsage.Length >= 1) Then
+        ElseIf (CodeUsage IsNot Nothing AndAlso CodeUsage.Length >= 1 AndAlso _
+                Short.TryParse(Microsoft.VisualBasic.Right(CodeUsage.Trim, 1), Usage)) Then
             Me.Code = CodeUsage.Trim.Substring(0, CodeUsage.Trim.Length - 1)
         Else
             ' Otherwise both are reset, because a failed TryParse still writes into Usage.

@@ -75,6 +75,8 @@ Public Class DaoTests
         Assert.True(db.ExecuteQuery("DELETE FROM T WHERE Qty=1"))
         Assert.True(db.CommitTransaction())
         Assert.Equal(1, Rows("SELECT * FROM T"))
+        Assert.False(db.CommitTransaction())
+        Assert.Equal("Validation de la transaction impossible", GB.Error.message.Message)
     End Sub
 
     <Fact>

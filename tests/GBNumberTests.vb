@@ -10,6 +10,7 @@ Public Class GBNumberTests
         Assert.False(b.Value)
         b.SQLToVB(-1)
         Assert.True(b.Value)
+        Assert.True(New GBBoolean().SQLToVB(1, EDBDriverType.EDBDTSQLServer))
     End Sub
 
     <Fact>

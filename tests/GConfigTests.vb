@@ -90,5 +90,10 @@ Public Class GConfigTests
         Assert.Equal("3", ini.ReadSection(ini.Filename, "b")("z"))
         Assert.True(ini.WriteSection("N", 0, Nothing, Nothing))
         Assert.False(ini.ReadString("N", "p", "", s))
+        Assert.True(ini.WriteSection("A", 2, {"x", "w"}, {"New", "Lyon"}))
+        ini.ReadString("A", "x", "", s)
+        Assert.Equal("New", s)
+        Assert.True(ini.ReadSection("A", n, keys, values))
+        Assert.Equal({"x", "w"}, keys)
     End Sub
 End Class

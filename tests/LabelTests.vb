@@ -9,6 +9,7 @@ Public Class LabelTests
         Assert.Equal("U+00E9", GKeyboardKey.GetKeyboardKeyFromKey("é").UnicodeKey)
         Assert.Equal("{", GKeyboardKey.GetKeyboardKeyFromKey("LeftCurlyBracket").Label)
         Assert.Equal("U+0020", GKeyboardKey.GetKeyboardKeyFromKey("Space").UnicodeKey)
+        Assert.Equal({"U+002E", "."}, {GKeyboardKey.GetKeyboardKeyFromKey(".").UnicodeKey, GKeyboardKey.GetKeyboardKeyFromKey(".").Label})
         Assert.Null(GKeyboardKey.GetKeyboardKeyFromKey("A"))
         Assert.Equal(85, GKeyboardKey.GetAllKeyboardKeys().Count)
     End Sub
@@ -23,6 +24,8 @@ Public Class LabelTests
         t = New GTicketCodeUsage("01", " AB12")
         Assert.Equal({"AB", "12"}, {t.Code, CStr(t.Usage)})
         t = New GTicketCodeUsage("01", "ABC")
+        Assert.Equal({"", "0"}, {t.Code, CStr(t.Usage)})
+        t = New GTicketCodeUsage("01", Nothing)
         Assert.Equal({"", "0"}, {t.Code, CStr(t.Usage)})
         Assert.Equal(New GTicketCodeUsage("01", "AB", 12), New GTicketCodeUsage("01", "AB12"))
         Assert.NotEqual(New GTicketCodeUsage("02", "AB", 12), New GTicketCodeUsage("01", "AB12"))
