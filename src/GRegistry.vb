@@ -14,14 +14,41 @@ Public Class GRegistry
     Public Function Init(ByRef Key As GDeclaration.HKEY_REGISTRY, ByRef Chemin As String) As Boolean
         Me.Hkey = Key
         Me.Path = Chemin
+        Init = True
     End Function
 
     Public Function ReadBinary(ByRef Key As String, ByRef Value As String) As Boolean
-        Dim OK As Boolean
+        Dim Ret As Boolean, Hkey As Integer, RetStr As String
+        Dim Cpt As Integer
 
-        OK = False
+        Ret = True
 
-        ReadBinary = OK
+        If Me.Hkey = 0 Then Ret = False
+
+        If Ret = True Then
+            ' Access mask 1 opens the key read-only and fails if the key is missing.
+            If RegOpenKeyEx(Me.Hkey, Me.Path, 0, 1, Hkey) = 0 Then
+                ' Sizing call: Cpt receives the byte count of the data, with no terminator to drop;
+                ' 0 means missing or empty. Type 3 is REG_BINARY.
+                RegQueryValueEx(Hkey, Key, 0, 3, 0, Cpt)
+                If Cpt < 1 Then
+                    Ret = False
+                Else
+                    RetStr = New String(" "c, Cpt + 1)
+                    RegQueryValueEx(Hkey, Key, 0, 3, RetStr, Cpt)
+                    Value = Left(RetStr, Cpt)
+                End If
+                RegCloseKey(Hkey)
+            Else
+                Ret = False
+            End If
+        End If
+
+        If Ret = False Then
+            GGlobal.GBI.Error.Init(MMessage, 16, 2, GDeclaration.EErrorLevel.EELWarning, "GRegistry", "ReadBinary", Me.Path + "\" + Key, "", 0, "")
+        End If
+
+        ReadBinary = Ret
     End Function
 
     Public Function ReadLong(ByRef Key As String, ByRef Value As Integer) As Boolean

@@ -66,10 +66,10 @@ Public Class GDongle
 
 
         ' Static locals are kept per instance and start at Date.MinValue, so the first call with a
-        ' TestPeriod always checks the key; after that, calls less than TestPeriod seconds later
-        ' return True without touching it.
+        ' TestPeriod always checks the key; only a check that passed starts the period, and calls
+        ' less than TestPeriod seconds after it return True without touching the key.
         If (TestPeriod = 0 Or (TestPeriod > 0 And DateDiff(DateInterval.Second, gstartTest, Now) >= TestPeriod)) Then
-            gstartTest = Now
+            ' The key is checked below.
         Else
             CheckDongleMsgBox = True
             Exit Function
@@ -78,6 +78,7 @@ Public Class GDongle
         ' The check repeats until the user answers Cancel; any other button retries.
         Do
             If CheckDongle(CompanyCode, bWithSale) Then
+                gstartTest = Now
                 CheckDongleMsgBox = True
                 Exit Function
             End If
@@ -224,8 +225,8 @@ Public Class GDrive
     Private Declare Function WNetOpenEnum Lib "mpr.dll" Alias "WNetOpenEnumA" (ByVal dwScope As Integer, ByVal dwType As Integer, ByVal dwUsage As Integer, ByRef lpNetResource As Integer, ByRef lphEnum As Integer) As Integer
     Private Declare Function WNetEnumResource Lib "mpr.dll" Alias "WNetEnumResourceA" (ByVal hEnum As Integer, ByRef lpcCount As Integer, ByRef lpBuffer As NETRESOURCE, ByRef lpBufferSize As Integer) As Integer
     Private Declare Function WNetCloseEnum Lib "mpr.dll" (ByVal hEnum As Integer) As Integer
-    Private Declare Function lstrlen Lib "kernel32" Alias "lstrlenA" (ByVal lpString As String) As Integer
-    Private Declare Function lstrcpy Lib "kernel32" Alias "lstrcpyA" (ByVal lpString1 As String, ByVal lpString2 As String) As Integer
+    Private Declare Function lstrlen Lib "kernel32" Alias "lstrlenA" (ByVal lpString As Integer) As Integer
+    Private Declare Function lstrcpy Lib "kernel32" Alias "lstrcpyA" (ByVal lpString1 As String, ByVal lpString2 As Integer) As Integer
 
     Private Enum Errors
         EmsgInsertDiskTitle
@@ -481,7 +482,7 @@ ErrHandler:
         ' spans 1024 entries.
         Dim tBuff() As NETRESOURCE
         Dim nBuff As Integer, hEnum As Integer, Result As Integer, i As Integer, buffEntries As Integer, posit As Integer
-        Dim lpString As String, drive As String, unc As String
+        Dim lpString As Integer, drive As String, unc As String
 
         ' Implementation for Windows NT
         ' **** obsolete for Windows 95 ******

@@ -19,6 +19,8 @@ Public Class SystemTests
         Assert.Equal("Lecture du registre impossible", GB.Error.message.Message)
         Assert.Equal("\k", GB.Error.Info)
         Assert.False(reg.ReadLong("k", n))
+        Assert.False(reg.ReadBinary("k", s))
+        Assert.Equal("ReadBinary", GB.Error.Method)
         Assert.False(reg.WriteString("k", "v"))
         Assert.Equal("Écriture dans le registre impossible", GB.Error.message.Message)
         Assert.False(reg.Delete("k"))
@@ -38,7 +40,9 @@ Public Class SystemTests
 
     <Fact>
     Public Sub DongleCheckDoesNotPassWithoutTheKey()
-        Assert.Throws(Of DllNotFoundException)(Function() New GDongle().CheckDongle(1, False))
+        Dim dongle As New GDongle()
+        Assert.Throws(Of DllNotFoundException)(Function() dongle.CheckDongleMsgBox(12, False, 60))
+        Assert.Throws(Of DllNotFoundException)(Function() dongle.CheckDongleMsgBox(12, False, 60))
     End Sub
 
     <Fact>
