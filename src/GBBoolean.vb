@@ -4,7 +4,7 @@ Public Class GBBoolean
     ' Default value
     Private mvarValue As Boolean = True
 
-    Public Event ValueChanged As EventHandler
+    <NonSerialized()> Public Event ValueChanged As EventHandler
 
     ' ---------------------------------------------------------------------------------------------
     ' Properties

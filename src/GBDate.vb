@@ -12,7 +12,7 @@ Public Class GBDate
 	Const DATENULL As Date = #1/1/1900#
 #End Region
 #Region "Proprietes publiques"
-	Public Event ValueChanged As EventHandler
+	<NonSerialized()> Public Event ValueChanged As EventHandler
 	''' <summary>
 	''' Valeur Date de l'objet
 	''' </summary>

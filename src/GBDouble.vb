@@ -5,7 +5,7 @@ Public Class GBDouble
 	''' Null sentinel: any value equal to -2000000000 reads as null.
 	''' </summary>
 	Private Const CDOUBLENULL As Integer = -2000000000
-	Public Event ValueChanged As EventHandler
+	<NonSerialized()> Public Event ValueChanged As EventHandler
 
 	Public Sub New()
 	End Sub
@@ -36,6 +36,9 @@ Public Class GBDouble
 	End Sub
 
 	Public Function VBtoSQL() As String
+		If DoubleIsNull() Then
+			Return "NULL"
+		End If
 		' Invariant culture keeps a dot as the decimal separator whatever the thread culture, e.g.
 		' 1234.5, never 1234,5.
 		Return mvarValue.ToString(System.Globalization.CultureInfo.InvariantCulture)
@@ -67,7 +70,7 @@ Public Class GBDouble
 	''' Tries the current culture first, then the invariant one; returns False only when both fail.
 	''' </summary>
 	Shared Function TryParseCurrentThenInvariant(
-			 s As String, ByRef result As String) As Boolean
+			 s As String, ByRef result As Double) As Boolean
 
 		' Use boolean returnCode to receive the value returned by TryParse.
 		Dim returnCode As Boolean = Double.TryParse(s, result)

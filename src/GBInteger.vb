@@ -1,7 +1,7 @@
 <Serializable()> _
 Public Class GBInteger
 	Private mvarValue As Short
-	Public Event ValueChanged As EventHandler
+	<NonSerialized()> Public Event ValueChanged As EventHandler
 
 
 	Public Property Value() As Short

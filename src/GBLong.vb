@@ -5,7 +5,7 @@ Public Class GBLong
 	''' A separate null flag lets zero stay a real value; any Value assignment clears it.
 	''' </summary>
 	Private nvarNULL As Boolean
-	Public Event ValueChanged As EventHandler
+	<NonSerialized()> Public Event ValueChanged As EventHandler
 
 
 	Public Property Value() As Integer

@@ -9,7 +9,7 @@ Imports Microsoft.VisualBasic.Compatibility
 ''' </summary>
 <Serializable()> Public Class GBString
 
-    Event ValueChanged As EventHandler
+    <NonSerialized()> Event ValueChanged As EventHandler
 
     Public Sub New()
         MyBase.New()
@@ -579,9 +579,8 @@ Public Class GBXMLNode
             Return False
         End Try
 
-        ' The first top-level node is converted whatever its type, so a leading declaration or
-        ' comment would be taken instead of the root element.
-        ConvertFromXML(MyDOM.FirstChild)
+        ' The root element is converted, past any leading declaration or comment.
+        ConvertFromXML(MyDOM.DocumentElement)
         Return True
 
     End Function
@@ -736,13 +735,8 @@ Public Class GBXMLNode
         Catch ex As Exception
             Return False
         End Try
-        ' With more than one top-level node the second is taken, on the assumption that the first
-        ' is the XML declaration.
-        If MyDOM.ChildNodes.Count = 1 Then
-            ConvertFromXML(MyDOM.ChildNodes(0))
-        Else
-            ConvertFromXML(MyDOM.ChildNodes(1))
-        End If
+        ' The root element is converted, past any declaration or comment around it.
+        ConvertFromXML(MyDOM.DocumentElement)
         Return True
 
     End Function
@@ -752,7 +746,7 @@ Public Class GBXMLNode
     '*************************************************************************************
     Public Function Save(FileName As String) As Boolean
         Dim XMLdoc As XmlDocument = ConvertToXml()
-        Dim NewFile As XmlWriter
+        Dim NewFile As XmlWriter = Nothing
         Dim Settings As New XmlWriterSettings()
         ' Written in code page 1252, with the declaration, no indenting and no newline changes.
         Settings.Encoding = System.Text.Encoding.GetEncoding(1252)
@@ -763,9 +757,11 @@ Public Class GBXMLNode
         Try
             NewFile = XmlWriter.Create(FileName, Settings)
             XMLdoc.Save(NewFile)
-            NewFile.Close()
         Catch ex As Exception
             Return False
+        Finally
+            ' The file is closed on failure too, so it is not left locked.
+            If NewFile IsNot Nothing Then NewFile.Close()
         End Try
         Return True
     End Function

@@ -166,9 +166,7 @@ L0:
     ' * GetSize
     ' * <para>This function returns size of a file</para>
     ' */
-    Public Function GetSize() As Integer
-        ' FileLen returns a Long, so narrowing it to Integer throws OverflowException for files of
-        ' 2 GB or more.
+    Public Function GetSize() As Long
         GetSize = FileLen(mvarPath)
     End Function
     '/**

@@ -442,7 +442,7 @@ Public Class GConfig
         Dim success As Boolean
         ' The deadline is GBI.Timeout seconds from the current clock time. It only matters when
         ' withTimeOut is True.
-        Dim timeout As DateTime = DateAdd(DateInterval.Second, GBI.Timeout, TimeOfDay)
+        Dim timeout As DateTime = DateAdd(DateInterval.Second, GBI.Timeout, Now)
         ' Without withTimeOut there is exactly one attempt. With it, attempts repeat without pause
         ' until success or the deadline.
         Do
@@ -462,7 +462,7 @@ Public Class GConfig
                 End If
             End If
         Loop Until success _
-             Or TimeOfDay > timeout _
+             Or Now > timeout _
              Or Not withTimeOut
 
         ' A failure with a non-empty default is turned into success, so the return value only
@@ -502,7 +502,7 @@ Public Class GConfig
                                ByRef Value As String,
                                Optional ByRef withTimeOut As Boolean = False) As Boolean
 
-        Dim timeout As DateTime = DateAdd(DateInterval.Second, GBI.Timeout, TimeOfDay)
+        Dim timeout As DateTime = DateAdd(DateInterval.Second, GBI.Timeout, Now)
         Dim success As Boolean
         Do
             If bUseOpenFile Then
@@ -517,7 +517,7 @@ Public Class GConfig
                 End If
             End If
         Loop Until success _
-             Or TimeOfDay > timeout _
+             Or Now > timeout _
              Or Not withTimeOut
 
         If Not success And DefaultValue <> "" Then
@@ -753,17 +753,18 @@ Public Class GConfig
         Dim tit As String = "[" & Section & "]"
         ' Positions here come from String.IndexOf and are 0-based, unlike in FindKeyDirect: pstart
         ' is the header's "[" and pnext the next header's "[" (or the length of the text). The
-        ' header is matched as the exact text "[Section]" anywhere in the file.
-        pstart = st.IndexOf(tit)
+        ' header is matched as the exact text "[Section]" at the start of a line, and so is the next
+        ' header, so a value holding "[...]" is neither.
+        pstart = (vbLf & st).IndexOf(vbLf & tit)
         If pstart >= 0 Then
             [rem] = st.Substring(pstart + 1)
         Else
             Return EFINDKEY.EFK_SECTION_NOT_FOUND
         End If
 
-        pnext = [rem].IndexOf("["c)
+        pnext = [rem].IndexOf(vbLf & "[")
         If pnext > 0 Then
-            pnext = pstart + 1 + pnext
+            pnext = pstart + 2 + pnext
             Value = st.Substring(pstart, pnext - pstart)
             Return EFINDKEY.EFK_OK
         Else
@@ -865,6 +866,7 @@ Public Class GConfig
             f.Close()
             Return Res
         Catch ex As Exception
+            If f IsNot Nothing Then f.Close()
             GBI.Error.Init(GGlobal.MMessage, 8, 1, GDeclaration.EErrorLevel.EELWarning, "GConfig", "ReadSection", Me.mvarName, Err.Description, Err.Number, "")
             Return False
         End Try
@@ -895,9 +897,9 @@ Public Class GConfig
 
                 linesInSection = sreader.ReadLine()
                 Do While linesInSection IsNot Nothing
-                    ' The pattern is unanchored, so any line containing "[...]" counts as a
-                    ' header, and the name runs from the first "[" to the last "]".
-                    match = Regex.Match(linesInSection, "\s*\[(?<section>.*)\]\s*", RegexOptions.IgnoreCase)
+                    ' Only a whole line "[...]" counts as a header, so a value holding "[...]" does
+                    ' not; the name runs from the first "[" to the last "]".
+                    match = Regex.Match(linesInSection, "^\s*\[(?<section>.*)\]\s*$", RegexOptions.IgnoreCase)
                     If match.Success AndAlso sectionFound Then
                         Exit Do
                     End If
@@ -1017,8 +1019,11 @@ Public Class GConfig
         ' mode, the header and lines then go after the current end of the file.
         If Not Me.DeleteSectionDirect(Section) Then Return False
         Try
+            Dim text As String = If(File.Exists(Me.mvarName), File.ReadAllText(Me.mvarName), "")
             ' MVSWITCH STREAMWRITER
             stwriter = New System.IO.StreamWriter(Me.mvarName, True, _cMyEncoding)
+            ' A last line without a line end is closed first, so the header starts its own line.
+            If text <> "" And Right(text, 1) <> vbLf Then stwriter.WriteLine()
 
             Dim j As Short
             stwriter.WriteLine("[" & Section & "]")

@@ -61,8 +61,8 @@ Public Class GFiles
             res = True
         Else
             'redefine the SourceDir and TargetDir with the fullname
-            If sourceDirectoryName <> SourceDir Then SourceDir = sourceDirectoryName
-            If targetDirectoryName <> TargetDir Then TargetDir = targetDirectoryName
+            If sourceDirectoryName <> "" And sourceDirectoryName <> SourceDir Then SourceDir = sourceDirectoryName
+            If targetDirectoryName <> "" And targetDirectoryName <> TargetDir Then TargetDir = targetDirectoryName
 
             'who is most complex? The one on the same device or not
             '-----------------------------------------------------------------------
@@ -98,9 +98,12 @@ Public Class GFiles
                         tempDirectory.Root = targetDirectory.Root
                         If Not tempDirectory.IsAccessible Then
                             res = tempDirectory.Create
+                        Else
+                            res = True
                         End If
-                        GBI.MoveFilesInDirectory(sourceDirectoryName, targetDirectoryName, Pattern)
-                        res = True
+                        If res Then
+                            res = GBI.MoveFilesInDirectory(sourceDirectoryName, targetDirectoryName, Pattern)
+                        End If
                     End If
                 Else 'not same device
                     ' Across drives the files are copied first and deleted afterwards. The source

@@ -68,6 +68,8 @@ Public Class GRegistry
                     ' Type 4 is REG_DWORD; other types leave Value unchanged but still return
                     ' True.
                     If RegType = 4 Then Value = RetLong
+                Else
+                    Ret = False
                 End If
 
                 RegCloseKey(Hkey)

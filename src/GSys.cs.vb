@@ -223,7 +223,7 @@ Public Class GDrive
     End Structure
 
     Private Declare Function WNetOpenEnum Lib "mpr.dll" Alias "WNetOpenEnumA" (ByVal dwScope As Integer, ByVal dwType As Integer, ByVal dwUsage As Integer, ByRef lpNetResource As Integer, ByRef lphEnum As Integer) As Integer
-    Private Declare Function WNetEnumResource Lib "mpr.dll" Alias "WNetEnumResourceA" (ByVal hEnum As Integer, ByRef lpcCount As Integer, ByRef lpBuffer As NETRESOURCE, ByRef lpBufferSize As Integer) As Integer
+    Private Declare Function WNetEnumResource Lib "mpr.dll" Alias "WNetEnumResourceA" (ByVal hEnum As Integer, ByRef lpcCount As Integer, ByVal lpBuffer As IntPtr, ByRef lpBufferSize As Integer) As Integer
     Private Declare Function WNetCloseEnum Lib "mpr.dll" (ByVal hEnum As Integer) As Integer
     Private Declare Function lstrlen Lib "kernel32" Alias "lstrlenA" (ByVal lpString As Integer) As Integer
     Private Declare Function lstrcpy Lib "kernel32" Alias "lstrcpyA" (ByVal lpString1 As String, ByVal lpString2 As Integer) As Integer
@@ -489,6 +489,9 @@ ErrHandler:
 
         ReDim tBuff(1023)
         Result = WNetOpenEnum(RESOURCE_CONNECTED, RESOURCETYPE_ANY, 0, 0, hEnum)
+        ' Pinned and passed by address, so the system fills the whole array in place and the names
+        ' it writes into it stay where the pointers say until the handle is freed.
+        Dim hBuff As Runtime.InteropServices.GCHandle = Runtime.InteropServices.GCHandle.Alloc(tBuff, Runtime.InteropServices.GCHandleType.Pinned)
 
         PathUNC = ""
 
@@ -497,7 +500,7 @@ ErrHandler:
             nBuff = 1024
             buffEntries = Len(tBuff(0)) * 1024
 
-            If WNetEnumResource(hEnum, nBuff, tBuff(0), buffEntries) = 0 Then
+            If WNetEnumResource(hEnum, nBuff, hBuff.AddrOfPinnedObject(), buffEntries) = 0 Then
                 For i = 0 To nBuff - 1
                     drive = ""
                     If tBuff(i).lpLocalName Then
@@ -529,5 +532,6 @@ ErrHandler:
 
         ' The enumeration handle is closed on every path through this function.
         Result = WNetCloseEnum(hEnum)
+        hBuff.Free()
     End Function
 End Class

@@ -224,11 +224,13 @@ Public Class GZip
                 ' Step 5 yields ReturnCount. It must be copied to UnZIPStringSize before step 6
                 ' fills ReturnString, as in GetComment.
                 dUnZip.ActionDZ = 5
-                dUnZip.UnZIPStringSize = dUnZip.ReturnCount
-                dUnZip.ActionDZ = 6
-                ' Root receives the comment written by ZIPFiles. It is left unchanged if
-                ' extraction failed.
-                Root = dUnZip.ReturnString
+                If dUnZip.ErrorCode = 0 Then
+                    dUnZip.UnZIPStringSize = dUnZip.ReturnCount
+                    dUnZip.ActionDZ = 6
+                    ' Root receives the comment written by ZIPFiles. It is left unchanged if
+                    ' a step failed.
+                    If dUnZip.ErrorCode = 0 Then Root = dUnZip.ReturnString
+                End If
             End If
         End If
         UnZIPFiles = dUnZip.ErrorCode

@@ -8,7 +8,8 @@ Public Class HashSign
     Private Shared _rsa As RSACryptoServiceProvider
     ''' <summary>
     ''' Decrypts the key only on first access, then reuses the same provider for every later Sign
-    ''' and Verify call.
+    ''' and Verify call. The provider is kept only once its key is imported, so a failed or
+    ''' concurrent first call never leaves one with a generated key.
     ''' </summary>
     Private Shared ReadOnly Property Rsa() As RSACryptoServiceProvider
         Get
@@ -16,8 +17,9 @@ Public Class HashSign
                 Dim cryptor As New GCryptor(GCryptor.ECryptorCodingType.ECCTrsa)
                 Dim key As String
                 key = cryptor.Decrypt(PRIVATE_KEY_CRYPTOR)
-                _rsa = New RSACryptoServiceProvider()
-                _rsa.FromXmlString(key)
+                Dim provider As New RSACryptoServiceProvider()
+                provider.FromXmlString(key)
+                _rsa = provider
             End If
             Return _rsa
         End Get

@@ -63,6 +63,10 @@ Public Class FileTests
         Assert.Equal("gz", f.GetExtension())
         Assert.Equal(Folder, f.GetDirPath())
         Assert.Equal(5, f.GetSize())
+        Using big As New FileStream(Folder & "\big.bin", FileMode.Create)
+            big.SetLength(3L * 1024 * 1024 * 1024)
+        End Using
+        Assert.Equal(3L * 1024 * 1024 * 1024, New GBasicFile(Folder & "\big.bin").GetSize())
         Assert.Equal(Today, f.GetFileDateTime().Value.Date)
         Assert.True(f.Copy(Folder & "\copy.gz"))
         Assert.True(File.Exists(Folder & "/copy.gz"))

@@ -10,6 +10,9 @@ Public Class FolderTests
         Assert.True(File.Exists(Folder & "/dst/a.txt"))
         Assert.True(File.Exists(Folder & "/src/b.log"))
         Assert.False(File.Exists(Folder & "/src/a.txt"))
+        MakeFile("blocker")
+        Assert.False(New GFiles().Move(source, Folder & "\blocker\dst", "*.log"))
+        Assert.True(File.Exists(Folder & "/src/b.log"))
     End Sub
 
     <Fact>

@@ -11,6 +11,12 @@ Public Class GBNumberTests
         b.SQLToVB(-1)
         Assert.True(b.Value)
         Assert.True(New GBBoolean().SQLToVB(1, EDBDriverType.EDBDTSQLServer))
+        ' A handler from this test, which is not serializable, stays out of the stream.
+        AddHandler b.ValueChanged, Sub(sender, e) GB.Language = ""
+        Dim stream As New MemoryStream()
+        Call New Runtime.Serialization.Formatters.Binary.BinaryFormatter().Serialize(stream, b)
+        stream.Position = 0
+        Assert.True(CType(New Runtime.Serialization.Formatters.Binary.BinaryFormatter().Deserialize(stream), GBBoolean).Value)
     End Sub
 
     <Fact>
@@ -20,10 +26,14 @@ Public Class GBNumberTests
         Assert.False(n.DoubleIsNull())
         n.SQLToVB(DBNull.Value)
         Assert.True(n.DoubleIsNull())
+        Assert.Equal("NULL", n.VBtoSQL())
         n.SQLToVB(2.25)
         Assert.Equal(2.25, n.Value)
         Assert.Equal(12.5, GBDouble.StringToDouble("12,5"))
         Assert.Equal(0.0, GBDouble.StringToDouble("abc"))
+        Dim parsed As Double
+        Assert.True(GBDouble.TryParseCurrentThenInvariant("0.30000000000000004", parsed))
+        Assert.Equal(0.30000000000000004, parsed)
     End Sub
 
     <Fact>

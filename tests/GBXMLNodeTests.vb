@@ -34,6 +34,15 @@ Public Class GBXMLNodeTests
         Assert.Equal("j", n.GetNextAttribute().Name)
         Assert.Equal("t", n.Value)
         Assert.Equal(1, n.GetNumberOfChildren())
+        Dim text As String = "<?xml version=""1.0""?><!-- note --><doc><c/></doc>"
+        Dim fromString As New GBXMLNode()
+        Assert.True(fromString.ConvertFromXMLString(text))
+        Assert.Equal("doc", fromString.Name)
+        Assert.Equal(1, fromString.GetNumberOfChildren())
+        File.WriteAllText(Folder & "\noted.xml", text)
+        Dim fromFile As New GBXMLNode()
+        Assert.True(fromFile.Load(Folder & "\noted.xml"))
+        Assert.Equal("doc", fromFile.Name)
         Assert.False(New GBXMLNode().ConvertFromXMLString("<r>"))
         Assert.False(New GBXMLNode().Load(Folder & "\missing.xml"))
     End Sub

@@ -95,5 +95,16 @@ Public Class GConfigTests
         Assert.Equal("New", s)
         Assert.True(ini.ReadSection("A", n, keys, values))
         Assert.Equal({"x", "w"}, keys)
+
+        ' Values holding "[...]" are neither headers nor the section's end.
+        ini = Direct("[B]" & vbCrLf & "j=[A]" & vbCrLf & "[A]" & vbCrLf & "k=[x]" & vbCrLf & "z=3" & vbCrLf)
+        Assert.Equal("3", ini.ReadSection(ini.Filename, "A")("z"))
+        Assert.True(ini.WriteSection("A", 1, {"k"}, {"y"}))
+        Assert.Equal("[B]" & vbCrLf & "j=[A]" & vbCrLf & "[A]" & Environment.NewLine & "k=y" & Environment.NewLine, File.ReadAllText(ini.Filename))
+
+        ini = Direct("[A]" & vbCrLf & "x=1")
+        Assert.True(ini.WriteSection("N", 1, {"p"}, {"7"}))
+        ini.ReadString("A", "x", "", s)
+        Assert.Equal("1", s)
     End Sub
 End Class
