@@ -185,7 +185,7 @@ Public Class GMDBAdoOleDb
 
     Public Function InitSqlServer(ByVal server As String, ByVal database As String, ByVal AllowDirtyRead As Boolean) As Boolean
         ' The connection is named "server\database" in error records, for example "srv\db".
-        Return Init(New Data.OleDb.OleDbConnection(MakeSqlServerConnectionString(server, database, GGlobal.GBI.UserName, GGlobal.GBI.Password)), False, server + "\" + database)
+        Return Init(New Data.OleDb.OleDbConnection(MakeSqlServerConnectionString(server, database, GGlobal.GBI.UserName, GGlobal.GBI.Password)), AllowDirtyRead, server + "\" + database)
     End Function
 
     Public Function InitJet(ByVal source As String, ByVal systemDB As String) As Boolean

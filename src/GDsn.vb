@@ -168,13 +168,13 @@ Public Class GDsn
         Select Case mvarDriverType
             Case GDeclaration.EDBDriverType.EDBDTAccess
 
-                ' Access attributes are joined with semicolons, and PageTimeout is fixed at 5.
-                strParam = "DSN=" & mvarName
-                strParam = strParam & ";DBQ=" & mvarAccessDBQ
-                strParam = strParam & ";FIL=MS Access"
-                strParam = strParam & ";PageTimeout=5"
+                ' Each pair ends in vbNullChar, as for SQL Server below, and PageTimeout is fixed at 5.
+                strParam = "DSN=" & mvarName & vbNullChar
+                strParam = strParam & "DBQ=" & mvarAccessDBQ & vbNullChar
+                strParam = strParam & "FIL=MS Access" & vbNullChar
+                strParam = strParam & "PageTimeout=5" & vbNullChar
                 ' SystemDB is added only when set, so no empty SystemDB key is written.
-                If mvarAccessSystemDB <> "" Then strParam = strParam & ";SystemDB=" & mvarAccessSystemDB
+                If mvarAccessSystemDB <> "" Then strParam = strParam & "SystemDB=" & mvarAccessSystemDB & vbNullChar
                 Res = SQLConfigDataSource(vbAPINull, Mode, "Microsoft Access Driver (*.mdb)", strParam)
 
             Case GDeclaration.EDBDriverType.EDBDTSQLServer
@@ -214,7 +214,7 @@ Public Class GDsn
         Select Case mvarDriverType
             Case GDeclaration.EDBDriverType.EDBDTAccess
 
-                strParam = "DSN=" & mvarName
+                strParam = "DSN=" & mvarName & vbNullChar
                 Success = SQLConfigDataSource(vbAPINull, Mode, "Microsoft Access Driver (*.mdb)", strParam)
 
             Case GDeclaration.EDBDriverType.EDBDTSQLServer
@@ -377,6 +377,7 @@ Public Class GDsn
                 l.Add(s)
             End If
         Next
+        regkey.Close()
         Return l.ToArray()
     End Function
 

@@ -85,30 +85,34 @@ Public Class GItemList
     ' A failed query gives an empty list, not Nothing, so callers cannot tell a failure from a
     ' query with no rows.
     If Not (MDB.ExecuteQueryWithResultNoNbr(query, hRs)) Then Return NewItemList
-    Do Until Not (hRs.Read)
-      Dim strCode As String = ObjectToString(hRs(CodeField))
-      Dim strCompanyCode As String = ObjectToString(hRs(CompanyCodeField))
-      Dim strLabel As String = ObjectToString(hRs(LabelField))
-      Dim s As String
-      If displayCode Then
-        If bDisplayCompanyCode Then
-          ' The extra 4 leave room for the "-" and a short company code. With CodeLength 5, code
-          ' "AB" and company "01", "AB-01" is padded to 9 characters before the label.
-          Dim size As Integer = CodeLength + 4
-          s = (strCode.Trim & "-" & strCompanyCode.Trim).PadRight(size) & strLabel
+    ' The reader is closed on errors too, not only after the last row.
+    Try
+      Do Until Not (hRs.Read)
+        Dim strCode As String = ObjectToString(hRs(CodeField))
+        Dim strCompanyCode As String = ObjectToString(hRs(CompanyCodeField))
+        Dim strLabel As String = ObjectToString(hRs(LabelField))
+        Dim s As String
+        If displayCode Then
+          If bDisplayCompanyCode Then
+            ' The extra 4 leave room for the "-" and a short company code. With CodeLength 5, code
+            ' "AB" and company "01", "AB-01" is padded to 9 characters before the label.
+            Dim size As Integer = CodeLength + 4
+            s = (strCode.Trim & "-" & strCompanyCode.Trim).PadRight(size) & strLabel
+          Else
+            ' A code longer than CodeLength is not cut, so its label is pushed right.
+            s = strCode.PadRight(CodeLength) & " " & strLabel
+          End If
         Else
-          ' A code longer than CodeLength is not cut, so its label is pushed right.
-          s = strCode.PadRight(CodeLength) & " " & strLabel
+          s = strLabel
         End If
-      Else
-        s = strLabel
-      End If
-      ' Code and Suffix are stored trimmed, so searches must pass trimmed values. Label keeps the
-      ' padded display text.
-      NewItemList.Add(New GItem(strCode.Trim, strCompanyCode.Trim, s))
-    Loop
-    hRs.Close()
-    hRs.Dispose()
+        ' Code and Suffix are stored trimmed, so searches must pass trimmed values. Label keeps the
+        ' padded display text.
+        NewItemList.Add(New GItem(strCode.Trim, strCompanyCode.Trim, s))
+      Loop
+    Finally
+      hRs.Close()
+      hRs.Dispose()
+    End Try
     Return NewItemList
   End Function
 
@@ -120,15 +124,19 @@ Public Class GItemList
     Dim newItemList As New GItemList(True, True) 'The list to be returned by the function
 
     If Not (MDB.ExecuteQueryWithResultNoNbr(query, hRs)) Then Return newItemList
-    Do Until Not (hRs.Read)
-      Dim strCode As String = ObjectToString(hRs(CodeField))
-      Dim strLabel As String = ObjectToString(hRs(LabelField))
-      Dim s As String = strCode.PadRight(CodeLength) & " " & strLabel
+    ' The reader is closed on errors too, not only after the last row.
+    Try
+      Do Until Not (hRs.Read)
+        Dim strCode As String = ObjectToString(hRs(CodeField))
+        Dim strLabel As String = ObjectToString(hRs(LabelField))
+        Dim s As String = strCode.PadRight(CodeLength) & " " & strLabel
 
-      newItemList.Add(New GItem(strCode.Trim, Nothing, s))
-    Loop
-    hRs.Close()
-    hRs.Dispose()
+        newItemList.Add(New GItem(strCode.Trim, Nothing, s))
+      Loop
+    Finally
+      hRs.Close()
+      hRs.Dispose()
+    End Try
     Return newItemList
   End Function
 

@@ -156,14 +156,18 @@ Public MustInherit Class GMDBAbstractAdo
         ' on success and after the second failure, so every call gets one retry.
         Static BeginTransationFail As Boolean = True
 
-        ' Transactions do not nest. A transaction still open is committed before a new one starts,
-        ' and any error from that commit is swallowed.
+        ' Transactions do not nest. A transaction still open is committed before a new one starts;
+        ' if that commit fails, it is reported, the transaction is dropped and no new one starts.
         If myTransaction IsNot Nothing Then
             Try
                 myTransaction.Commit()
                 myTransaction.Dispose()
                 myTransaction = Nothing
             Catch ex2 As Exception
+                OnTraceError(System.Reflection.MethodBase.GetCurrentMethod.Name, ex2, "", DateTime.Now)
+                GBI.Error.InitWithString(ex2.Message, GDeclaration.EErrorLevel.EELFATAL, Me.GetType.Name, System.Reflection.MethodBase.GetCurrentMethod.Name, "", "", 0, "")
+                Me.DisposeTransaction()
+                Return False
             End Try
         End If
 
@@ -284,9 +288,11 @@ Public MustInherit Class GMDBAbstractAdo
         Try
             Dim row As DataRow
             For Each row In dt.Rows
-                ' SetAdded works only on rows in the Unchanged state. Marking every row Added
-                ' makes Update issue one INSERT per row, whatever the row's earlier state.
-                row.SetAdded()
+                ' SetAdded works only on rows in the Unchanged state, so a modified row first keeps
+                ' its values and a row already Added stays so. Every row then being Added makes
+                ' Update issue one INSERT per row, whatever the row's earlier state.
+                If row.RowState = DataRowState.Modified Then row.AcceptChanges()
+                If row.RowState = DataRowState.Unchanged Then row.SetAdded()
             Next
 
             ' The builder derives the INSERT from this SELECT's schema, so dt's column names must

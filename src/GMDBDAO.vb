@@ -335,7 +335,7 @@ L0:
             Dim foundTD As DAO.TableDef = Nothing
             On Error Resume Next
             For Each loopTD As DAO.TableDef In Base.TableDefs
-                If loopTD.Name = SourceTableName Then
+                If loopTD.Name = LinkTableName Then
                     foundTD = loopTD
                     Exit For
                 End If
@@ -426,6 +426,8 @@ L0:
         FileClose(FichID)
         Return True
 L0:
+        ' The file is closed on errors too, so later calls can open file number 1 again.
+        FileClose(FichID)
         Exit Function
     End Function
 
@@ -443,8 +445,9 @@ L0:
 
     Public Function ChangePassword(ByVal DBPath As String, ByVal OldPassword As String, ByVal NewPassword As String) As Boolean
         On Error GoTo L0
-        ' Opens exclusively and read-write with the old password; Base now refers to this
-        ' connection.
+        ' Opens exclusively and read-write with the old password, after closing the connection Base
+        ' held; Base now refers to this connection.
+        If Base IsNot Nothing Then Base.Close()
         Base = DAODBEngine_definst.Workspaces(0).OpenDatabase(DBPath, True, False, "MS Access;PWD=" & OldPassword)
         Base.NewPassword(OldPassword, NewPassword)
         Return True

@@ -106,6 +106,10 @@ Public Class DaoTests
         Assert.False(db.LinkedTableCreateSQL("LinkedX", GDsn.MakeDsnSQLServer("S", "srv", "db"), "Missing", "u", "secret"))
         Assert.Contains("PWD=XXXXXXXXX", GB.Error.Info)
         Assert.DoesNotContain("secret", GB.Error.Info)
+        ' A link that cannot be appended, here to a database opened read-only, is a failure.
+        db.Base.Close()
+        db.Base = New DAO.DBEngine().Workspaces(0).OpenDatabase(dbFile, False, True)
+        Assert.False(db.LinkedTableCreateAccess("LinkedR", dsn, "T"))
     End Sub
 
     <Fact>
@@ -114,6 +118,7 @@ Public Class DaoTests
         Call New Random(1).NextBytes(bytes)
         Dim picture As String = Folder & "\pic.bin"
         File.WriteAllBytes(picture.Replace("\", "/"), bytes)
+        Assert.False(db.CopyPictureIntoField(Nothing, picture))
         Assert.True(db.ExecuteQuery("CREATE TABLE Pics (Id INTEGER, Pic BLOB)"))
         Assert.True(db.ExecuteQuery("INSERT INTO Pics (Id) VALUES (1)"))
         Dim rs As DAO.Recordset = db.Base.OpenRecordset("SELECT * FROM Pics WHERE Id=1")

@@ -72,6 +72,15 @@ Public Class OdbcTests
         db.ExecuteQueryWithResult("SELECT * FROM Items", rs, n)
         Assert.Equal(3, n)
         Assert.True(db.EndTransaction(True))
+        ' A new transaction reports the failed commit of the one still open.
+        Assert.True(db.ExecuteQuery("PRAGMA foreign_keys=ON"))
+        Assert.True(db.ExecuteQuery("CREATE TABLE Lines (Code VARCHAR(10) REFERENCES Items(Code) DEFERRABLE INITIALLY DEFERRED)"))
+        Assert.True(db.BeginTransaction())
+        Assert.True(db.ExecuteQuery("INSERT INTO Lines VALUES ('Z')"))
+        Assert.False(db.BeginTransaction())
+        Assert.Contains("FOREIGN KEY", GB.Error.message.Message)
+        db.ExecuteQueryWithResult("SELECT * FROM Lines", rs, n)
+        Assert.Equal(0, n)
     End Sub
 
     <Fact>
@@ -100,6 +109,11 @@ Public Class OdbcTests
         Assert.True(db.InsertDataTable(table, "Items"))
         Dim rs As GMDBResultSet = Nothing, n As Integer
         db.ExecuteQueryWithResult("SELECT * FROM Items WHERE Label LIKE '%silon'", rs, n)
+        Assert.Equal(1, n)
+        Dim fresh As DataTable = table.Clone()
+        fresh.Rows.Add("F", "01", "Phi")
+        Assert.True(db.InsertDataTable(fresh, "Items"))
+        db.ExecuteQueryWithResult("SELECT * FROM Items WHERE Code='F'", rs, n)
         Assert.Equal(1, n)
     End Sub
 
