@@ -344,7 +344,7 @@ Imports Microsoft.VisualBasic.Compatibility
     ''' Works left to right without overlaps. Inserted text is not searched again, and Value is
     ''' written once at the end. E.g. replacing aa by a in aaaa gives aa.
     ''' </summary>
-    Public Sub Replace(Search As String, Replace_Renamed As String, Compare As CompareMethod)
+    Public Sub Replace(Search As String, Replacement As String, Compare As CompareMethod)
         Dim i, k As Integer
         Dim tmp As String
         If Search <> "" Then
@@ -354,7 +354,7 @@ Imports Microsoft.VisualBasic.Compatibility
             Do While (i > 0)
                 i = InStr(k, Value, Search, Compare)
                 If i > 0 Then
-                    tmp = tmp & Mid(Value, k, i - k) & Replace_Renamed
+                    tmp = tmp & Mid(Value, k, i - k) & Replacement
                     k = i + Len(Search)
                 End If
             Loop
@@ -988,9 +988,7 @@ Public Class GColItem
 
     Public ReadOnly Property Key As String
         Get
-            Dim Key_Renamed As String
-            Key_Renamed = mvarKey
-            Return Key_Renamed
+            Return mvarKey
         End Get
     End Property
 

@@ -310,11 +310,11 @@ L0:
     ' * SetReadOnly
     ' * <para>This function sets readonly for this file</para>
     ' */
-    Public Function SetReadOnly(ByRef ReadOnly_Renamed As Boolean) As Boolean
+    Public Function SetReadOnly(ByRef [ReadOnly] As Boolean) As Boolean
         On Error GoTo L0
         ' This clears the bit and then sets it only if requested, leaving other attributes intact.
         ' For example, 33 (ReadOnly + Archive) with False becomes 32.
-        SetAttr(mvarPath, (GetAttr(mvarPath) And Not vbReadOnly) Or IIf(ReadOnly_Renamed, vbReadOnly, 0))
+        SetAttr(mvarPath, (GetAttr(mvarPath) And Not vbReadOnly) Or IIf([ReadOnly], vbReadOnly, 0))
         ' Returning here keeps a successful call from falling into the error handler.
         Return True
 L0:
@@ -337,9 +337,9 @@ L0:
     ' * SetSystem
     ' * <para>This function sets System for this file</para>
     ' */
-    Public Function SetSystem(ByRef System_Renamed As Boolean) As Boolean
+    Public Function SetSystem(ByRef System As Boolean) As Boolean
         On Error GoTo L0
-        SetAttr(mvarPath, (GetAttr(mvarPath) And Not vbSystem) Or IIf(System_Renamed, vbSystem, 0))
+        SetAttr(mvarPath, (GetAttr(mvarPath) And Not vbSystem) Or IIf(System, vbSystem, 0))
         Return True
 L0:
         GBI.Error.Init(MMessage, 18, GBasicFile.EBasicFile.EErrSetAttr, EErrorLevel.EELWarning, "GBasicFile", "SetSystem", mvarPath, Err.Description, Err.Number, "")

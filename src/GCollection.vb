@@ -117,7 +117,7 @@ Public Class GCollection
     ''' Selection sort. Remove and then Add with Before:=i moves the item while keeping its key.
     ''' Info values are compared late-bound, so they must be mutually comparable.
     ''' </summary>
-    Public Sub SortByValue(Optional ByRef Asc_Renamed As Boolean = True)
+    Public Sub SortByValue(Optional ByRef Ascending As Boolean = True)
         Dim i, j As Short
         Dim Maxindex As Integer
         Dim ajIt As GColItem
@@ -125,7 +125,7 @@ Public Class GCollection
             ' trova il minimo tra i e List.Count
             Maxindex = i
             For j = i + 1 To List.Count
-                If Asc_Renamed Then
+                If Ascending Then
                     If CType(List(j), GColItem).Info < CType(List(Maxindex), GColItem).Info Then
                         Maxindex = j
                     End If
@@ -141,7 +141,7 @@ Public Class GCollection
         Next
     End Sub
 
-    Public Sub SortByKey(Optional ByRef Asc_Renamed As Boolean = True)
+    Public Sub SortByKey(Optional ByRef Ascending As Boolean = True)
         Dim i, j As Short
         Dim Maxindex As Integer
         Dim ajIt As GColItem
@@ -149,7 +149,7 @@ Public Class GCollection
             ' trova il minimo tra i e List.Count
             Maxindex = i
             For j = i + 1 To List.Count
-                If Asc_Renamed Then
+                If Ascending Then
                     If CType(List(j), GColItem).Key < CType(List(Maxindex), GColItem).Key Then
                         Maxindex = j
                     End If

@@ -1059,7 +1059,7 @@ Public Class GConfig
         EFK_SECTION_NOT_FOUND
     End Enum
 
-    Private Enum Error_Renamed
+    Private Enum ELabel
         EWriteString
         EReadString
     End Enum

@@ -195,5 +195,5 @@ Friend Module UpgradeSupport
     ''' <summary>
     ''' No initializer, so this is Nothing until assigned.
     ''' </summary>
-    Friend DAODBEngine_definst As DAO.DBEngine
+    Friend DAODBEngine As DAO.DBEngine
 End Module

@@ -36,7 +36,7 @@ Public Class GGBasic
     Public ActiveSeasonCode As String = ""
 
     Public Sub New()
-        DAODBEngine_definst = New DAO.DBEngine
+        DAODBEngine = New DAO.DBEngine
     End Sub
 
     ''' <summary>
@@ -201,7 +201,7 @@ Public Class GGBasic
         Dim compacted As String = DBPath & ".compact"
         Try
             If IO.File.Exists(compacted) Then IO.File.Delete(compacted)
-            DAODBEngine_definst.CompactDatabase(DBPath, compacted)
+            DAODBEngine.CompactDatabase(DBPath, compacted)
             If WithSave Then
                 IO.File.Copy(DBPath, IO.Path.ChangeExtension(DBPath, ".bak"), True)
             End If

@@ -11,7 +11,7 @@ Public Class GMDBDAO
         OnlyWhenMainFieldIsNotNull
     End Enum
 
-    Private Enum Error_Renamed
+    Private Enum ELabel
         EInit = 0
         EBeginTransaction = 1
         EExecuteQueryWithResult = 2
@@ -54,7 +54,7 @@ Public Class GMDBDAO
         On Error GoTo L0
         HasRetry = False
         Err.Clear()
-        Base = DAODBEngine_definst.Workspaces(0).OpenDatabase(DataBaseName, exclusive)
+        Base = DAODBEngine.Workspaces(0).OpenDatabase(DataBaseName, exclusive)
         BaseType = GDeclaration.EDBDriverType.EDBDTAccess
         Init = True
         Exit Function
@@ -74,7 +74,7 @@ L0:
         ' Errors reach here with no retry left; Base is cleared so a failed Init leaves no
         ' connection.
         OnTrace(GBasicCS.TraceLevel.Error, _dataBaseName, System.Reflection.MethodBase.GetCurrentMethod.Name, Now.Subtract(Started).TotalSeconds, Err().Description & " (" & Err().Number & ")", "")
-        GGlobal.GBI.Error.Init(GGlobal.MMessage, GDeclaration.Error_Class.EGDBErrors, Error_Renamed.EInit, GDeclaration.EErrorLevel.EELFATAL, "GMDBDAO", "Init", DataBaseName, Err().Description, Err().Number, "")
+        GGlobal.GBI.Error.Init(GGlobal.MMessage, GDeclaration.Error_Class.EGDBErrors, ELabel.EInit, GDeclaration.EErrorLevel.EELFATAL, "GMDBDAO", "Init", DataBaseName, Err().Description, Err().Number, "")
         Base = Nothing
         Init = False
     End Function
@@ -82,10 +82,10 @@ L0:
     Public Function RollBackTransaction() As Boolean
         Dim Started As Date = Now
         Try
-            DAODBEngine_definst.Workspaces(0).Rollback()
+            DAODBEngine.Workspaces(0).Rollback()
         Catch ex As Exception
             OnTraceError(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, "", Started)
-            GGlobal.GBI.Error.Init(GGlobal.MMessage, Error_Class.EGDBErrors, Error_Renamed.ERollBackFailed, EErrorLevel.EELFATAL, "GMDBDAO", System.Reflection.MethodBase.GetCurrentMethod.Name, Base.Name, ex.Message, 0, "")
+            GGlobal.GBI.Error.Init(GGlobal.MMessage, Error_Class.EGDBErrors, ELabel.ERollBackFailed, EErrorLevel.EELFATAL, "GMDBDAO", System.Reflection.MethodBase.GetCurrentMethod.Name, Base.Name, ex.Message, 0, "")
             RollBackTransaction = False
             Exit Function
         End Try
@@ -95,10 +95,10 @@ L0:
     Public Function CommitTransaction() As Boolean
         Dim Started As Date = Now
         Try
-            DAODBEngine_definst.Workspaces(0).CommitTrans()
+            DAODBEngine.Workspaces(0).CommitTrans()
         Catch ex As Exception
             OnTraceError(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, "", Started)
-            GGlobal.GBI.Error.Init(GGlobal.MMessage, Error_Class.EGDBErrors, Error_Renamed.ECommitFailed, EErrorLevel.EELFATAL, "GMDBDAO", System.Reflection.MethodBase.GetCurrentMethod.Name, Base.Name, ex.Message, 0, "")
+            GGlobal.GBI.Error.Init(GGlobal.MMessage, Error_Class.EGDBErrors, ELabel.ECommitFailed, EErrorLevel.EELFATAL, "GMDBDAO", System.Reflection.MethodBase.GetCurrentMethod.Name, Base.Name, ex.Message, 0, "")
             CommitTransaction = False
             Exit Function
         End Try
@@ -110,10 +110,10 @@ L0:
         Try
             ' DAO transactions belong to the workspace, so they cover every database opened in
             ' Workspaces(0).
-            DAODBEngine_definst.Workspaces(0).BeginTrans()
+            DAODBEngine.Workspaces(0).BeginTrans()
         Catch ex As Exception
             OnTraceError(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, "", Started)
-            GGlobal.GBI.Error.Init(GGlobal.MMessage, Error_Class.EGDBErrors, Error_Renamed.EBeginTransaction, EErrorLevel.EELWarning, "GMDBDAO", System.Reflection.MethodBase.GetCurrentMethod.Name, Base.Name, ex.Message, 0, "")
+            GGlobal.GBI.Error.Init(GGlobal.MMessage, Error_Class.EGDBErrors, ELabel.EBeginTransaction, EErrorLevel.EELWarning, "GMDBDAO", System.Reflection.MethodBase.GetCurrentMethod.Name, Base.Name, ex.Message, 0, "")
             BeginTransaction = False
             Exit Function
         End Try
@@ -146,7 +146,7 @@ L0:
         Catch ex As Exception
             OnTraceError("ExecuteQuery", ex, query, Started)
 
-            GBI.Error.Init(MMessage, Error_Class.EGDBErrors, Error_Renamed.EExecuteQuery, EErrorLevel.EELFATAL, "GMDBDAO", "ExecuteQuery", "", Err().Description & vbCrLf & vbCrLf & query, Err().Number, "")
+            GBI.Error.Init(MMessage, Error_Class.EGDBErrors, ELabel.EExecuteQuery, EErrorLevel.EELFATAL, "GMDBDAO", "ExecuteQuery", "", Err().Description & vbCrLf & vbCrLf & query, Err().Number, "")
             ExecuteQuery = False
         End Try
     End Function
@@ -163,7 +163,7 @@ L0:
             Result = Base.OpenRecordset(Query)
         Catch ex As Exception
             OnTraceError("ExecuteQueryWithResult", ex, Query, Started)
-            GGlobal.GBI.Error.Init(GGlobal.MMessage, Error_Class.EGDBErrors, Error_Renamed.EExecuteQueryWithResult, EErrorLevel.EELFATAL, "GMDBDAO", "ExecuteQueryWithResult", "", ex.Message & vbCrLf & vbCrLf & Query, 0, "")
+            GGlobal.GBI.Error.Init(GGlobal.MMessage, Error_Class.EGDBErrors, ELabel.EExecuteQueryWithResult, EErrorLevel.EELFATAL, "GMDBDAO", "ExecuteQueryWithResult", "", ex.Message & vbCrLf & vbCrLf & Query, 0, "")
             ExecuteQueryWithResult = False
             Exit Function
         End Try
@@ -211,7 +211,7 @@ L0:
 
         Result = ExecuteQuery(Query)
         If Result = False And FirstLevelError = False Then
-            GGlobal.GBI.Error.Init(GGlobal.MMessage, Error_Class.EGDBErrors, Error_Renamed.ELockdatabase, EErrorLevel.EELFATAL, "GMDBDAO", "LockDatabase", "", "", 0, "")
+            GGlobal.GBI.Error.Init(GGlobal.MMessage, Error_Class.EGDBErrors, ELabel.ELockdatabase, EErrorLevel.EELFATAL, "GMDBDAO", "LockDatabase", "", "", 0, "")
         End If
         LockDatabase = Result
     End Function
@@ -228,7 +228,7 @@ L0:
 
         Result = ExecuteQuery(Query)
         If Result = False And FirstLevelError = False Then
-            GGlobal.GBI.Error.Init(GGlobal.MMessage, Error_Class.EGDBErrors, Error_Renamed.EunLockdatabase, EErrorLevel.EELFATAL, "GMDBDAO", "UNLockDatabase", "", "", 0, "")
+            GGlobal.GBI.Error.Init(GGlobal.MMessage, Error_Class.EGDBErrors, ELabel.EunLockdatabase, EErrorLevel.EELFATAL, "GMDBDAO", "UNLockDatabase", "", "", 0, "")
         End If
         UnLockDatabase = Result
     End Function
@@ -247,7 +247,7 @@ L0:
 
         Result = ExecuteQuery(Query)
         If Result = False And FirstLevelError = False Then
-            GGlobal.GBI.Error.Init(GGlobal.MMessage, Error_Class.EGDBErrors, Error_Renamed.ELockdatabase, EErrorLevel.EELFATAL, "GMDBDAO", "LockTable", "", "", 0, "")
+            GGlobal.GBI.Error.Init(GGlobal.MMessage, Error_Class.EGDBErrors, ELabel.ELockdatabase, EErrorLevel.EELFATAL, "GMDBDAO", "LockTable", "", "", 0, "")
         End If
 
         LockTable = Result
@@ -265,7 +265,7 @@ L0:
         Result = ExecuteQuery(Query)
 
         If Result = False And FirstLevelError = False Then
-            GGlobal.GBI.Error.Init(GGlobal.MMessage, Error_Class.EGDBErrors, Error_Renamed.EunLockdatabase, EErrorLevel.EELFATAL, "GMDBDAO", "UNLockTable", "", "", 0, "")
+            GGlobal.GBI.Error.Init(GGlobal.MMessage, Error_Class.EGDBErrors, ELabel.EunLockdatabase, EErrorLevel.EELFATAL, "GMDBDAO", "UNLockTable", "", "", 0, "")
         End If
         UnLockTable = Result
     End Function
@@ -357,7 +357,7 @@ L0:
                 mstring.Value = Left(mstring.Value, lpwd - 1) & "PWD=XXXXXXXXX" & Mid(mstring.Value, lpwd2)
             End If
             ' on efface le mot de passe
-            GGlobal.GBI.Error.Init(GGlobal.MMessage, Error_Class.EGDBErrors, Error_Renamed.ELinkTableCreateFailed, EErrorLevel.EELFATAL, "GMDBDAO", "LinkedTableCreate", LinkTableName & " " & SourceTableName & " " & mstring.Value, "", 0, "")
+            GGlobal.GBI.Error.Init(GGlobal.MMessage, Error_Class.EGDBErrors, ELabel.ELinkTableCreateFailed, EErrorLevel.EELFATAL, "GMDBDAO", "LinkedTableCreate", LinkTableName & " " & SourceTableName & " " & mstring.Value, "", 0, "")
             Return False
         End If
         Return True
@@ -385,7 +385,7 @@ L0:
         Try
             Base.TableDefs.Delete(LinkTableName)
         Catch ex As Exception
-            GBI.Error.Init(MMessage, Error_Class.EGDBErrors, Error_Renamed.ELinkTableDeleteFailed, EErrorLevel.EELFATAL, "GMDBDAO", "LinkedTableDelete", LinkTableName, ex.Message, 0, "")
+            GBI.Error.Init(MMessage, Error_Class.EGDBErrors, ELabel.ELinkTableDeleteFailed, EErrorLevel.EELFATAL, "GMDBDAO", "LinkedTableDelete", LinkTableName, ex.Message, 0, "")
             Return False
         End Try
 
@@ -448,11 +448,11 @@ L0:
         ' Opens exclusively and read-write with the old password, after closing the connection Base
         ' held; Base now refers to this connection.
         If Base IsNot Nothing Then Base.Close()
-        Base = DAODBEngine_definst.Workspaces(0).OpenDatabase(DBPath, True, False, "MS Access;PWD=" & OldPassword)
+        Base = DAODBEngine.Workspaces(0).OpenDatabase(DBPath, True, False, "MS Access;PWD=" & OldPassword)
         Base.NewPassword(OldPassword, NewPassword)
         Return True
 L0:
-        GGlobal.GBI.Error.Init(GGlobal.MMessage, Error_Class.EGDBErrors, Error_Renamed.EChangePasswordFailed, EErrorLevel.EELFATAL, "GMDBDAO", "ChangePassword", DBPath, Err().Description, 0, "")
+        GGlobal.GBI.Error.Init(GGlobal.MMessage, Error_Class.EGDBErrors, ELabel.EChangePasswordFailed, EErrorLevel.EELFATAL, "GMDBDAO", "ChangePassword", DBPath, Err().Description, 0, "")
         Return False
     End Function
 

@@ -343,13 +343,13 @@ ErrHandler:
     End Function
 
     Public Function IsRemote() As Boolean
-        Dim err_Renamed As Boolean
+        Dim remote As Boolean
 
         ' A path starting with \\ is remote without asking the system.
-        err_Renamed = (Left(Value, 2) = "\\")
-        If Not err_Renamed Then err_Renamed = (DriveType() = GDeclaration.EDriveType.remote)
+        remote = (Left(Value, 2) = "\\")
+        If Not remote Then remote = (DriveType() = GDeclaration.EDriveType.remote)
 
-        IsRemote = err_Renamed
+        IsRemote = remote
     End Function
 
     Public Function BytesFree() As Long

@@ -242,7 +242,7 @@ Public Class GZip
     ''' listed p1 code, sz1 is replaced with the localized text and rc is set to 0. Unlisted codes
     ''' keep the default text.
     ''' </summary>
-    Private Sub dUnZip_UnZipMessageCallback1(ByRef MsgID As Integer, ByRef mbType As Integer, ByRef p1 As Integer, ByRef p2 As Integer, ByRef sz1 As String, ByRef sz2 As String, ByRef rc As Integer) Handles dUnZip.UnZipMessageCallback
+    Private Sub dUnZip_UnZipMessageCallback(ByRef MsgID As Integer, ByRef mbType As Integer, ByRef p1 As Integer, ByRef p2 As Integer, ByRef sz1 As String, ByRef sz2 As String, ByRef rc As Integer) Handles dUnZip.UnZipMessageCallback
         Select Case MsgID
             Case 13
                 Select Case p1
@@ -287,7 +287,7 @@ Public Class GZip
     ''' Same scheme as the unzip handler, using message group 10. p1 codes not listed keep the
     ''' control's text.
     ''' </summary>
-    Private Sub dZip_ZipMessageCallback1(ByRef MsgID As Integer, ByRef mbType As Integer, ByRef p1 As Integer, ByRef p2 As Integer, ByRef sz1 As String, ByRef sz2 As String, ByRef rc As Integer) Handles dZip.ZipMessageCallback
+    Private Sub dZip_ZipMessageCallback(ByRef MsgID As Integer, ByRef mbType As Integer, ByRef p1 As Integer, ByRef p2 As Integer, ByRef sz1 As String, ByRef sz2 As String, ByRef rc As Integer) Handles dZip.ZipMessageCallback
         Select Case MsgID
             Case 13
                 Select Case p1
@@ -344,14 +344,14 @@ Public Class GZip
     ''' Forwarded ByRef so the caller can rename the item or set rc for the control. Rename
     ''' callbacks are enabled in initZIPCmdStruct.
     ''' </summary>
-    Private Sub dZip_ZipRenameCallback1(ByRef ItemName As String, ByRef iDate As Integer, ByRef iTime As Integer, ByRef lAttrib As Integer, ByRef OrigItemName As String, ByRef rc As Integer) Handles dZip.ZipRenameCallback
+    Private Sub dZip_ZipRenameCallback(ByRef ItemName As String, ByRef iDate As Integer, ByRef iTime As Integer, ByRef lAttrib As Integer, ByRef OrigItemName As String, ByRef rc As Integer) Handles dZip.ZipRenameCallback
         RaiseEvent ZipRenameCallback(ItemName, iDate, iTime, lAttrib, OrigItemName, rc)
     End Sub
 
     ''' <summary>
     ''' Forwarded ByRef so the caller's changes to the name and rc reach the unzip control.
     ''' </summary>
-    Private Sub dUnZip_UnZipRenameCallback1(ByRef ItemName As String, ByRef iDate As Integer, ByRef iTime As Integer, ByRef lAttrib As Integer, ByRef OrigItemName As String, ByRef rc As Integer) Handles dUnZip.UnZipRenameCallback
+    Private Sub dUnZip_UnZipRenameCallback(ByRef ItemName As String, ByRef iDate As Integer, ByRef iTime As Integer, ByRef lAttrib As Integer, ByRef OrigItemName As String, ByRef rc As Integer) Handles dUnZip.UnZipRenameCallback
         RaiseEvent UnZipRenameCallback(ItemName, iDate, iTime, lAttrib, OrigItemName, rc)
     End Sub
 
