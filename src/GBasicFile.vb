@@ -71,7 +71,7 @@ Public Class GBasicFile
 L0:
         ' Failures are reported as warnings with the new name appended, and False is returned
         ' instead of raising.
-        GBI.Error.Init(MMessage, 18, GBasicFile.EBasicFile.EErrRename, EErrorLevel.EELWarning, "GBasicFile", "Rename", mvarPath, Err.Description & vbCrLf & vbCrLf & Newname, Err.Number, "")
+        GBI.Error.Init(MMessage, EGBDomain.EGBDBasicFile, GBasicFile.EBasicFile.EErrRename, EErrorLevel.EELWarning, "GBasicFile", "Rename", mvarPath, Err.Description & vbCrLf & vbCrLf & Newname, Err.Number, "")
         Rename = False
     End Function
     '/**
@@ -87,7 +87,7 @@ L0:
         Move = True
         Exit Function
 L0:
-        GBI.Error.Init(MMessage, 18, GBasicFile.EBasicFile.EErrMove, EErrorLevel.EELWarning, "GBasicFile", "Move", mvarPath, Err.Description & vbCrLf & vbCrLf & NewPath, Err.Number, "")
+        GBI.Error.Init(MMessage, EGBDomain.EGBDBasicFile, GBasicFile.EBasicFile.EErrMove, EErrorLevel.EELWarning, "GBasicFile", "Move", mvarPath, Err.Description & vbCrLf & vbCrLf & NewPath, Err.Number, "")
         Move = False
     End Function
     '/**
@@ -102,7 +102,7 @@ L0:
             Delete = True
         Catch ex As Exception
             ' The exception carries no VB error number, so 0 is passed.
-            GBI.Error.Init(MMessage, 18, GBasicFile.EBasicFile.EErrDelete, EErrorLevel.EELWarning, "GBasicFile", "Delete", mvarPath, ex.Message, 0, "")
+            GBI.Error.Init(MMessage, EGBDomain.EGBDBasicFile, GBasicFile.EBasicFile.EErrDelete, EErrorLevel.EELWarning, "GBasicFile", "Delete", mvarPath, ex.Message, 0, "")
             Delete = False
         End Try
     End Function
@@ -318,7 +318,7 @@ L0:
         ' Returning here keeps a successful call from falling into the error handler.
         Return True
 L0:
-        GBI.Error.Init(MMessage, 18, GBasicFile.EBasicFile.EErrSetAttr, EErrorLevel.EELWarning, "GBasicFile", "SetReadOnly", mvarPath, Err.Description, Err.Number, "")
+        GBI.Error.Init(MMessage, EGBDomain.EGBDBasicFile, GBasicFile.EBasicFile.EErrSetAttr, EErrorLevel.EELWarning, "GBasicFile", "SetReadOnly", mvarPath, Err.Description, Err.Number, "")
         SetReadOnly = False
     End Function
     '/**
@@ -330,7 +330,7 @@ L0:
         SetAttr(mvarPath, (GetAttr(mvarPath) And Not vbHidden) Or IIf(Hidden, vbHidden, 0))
         Return True
 L0:
-        GBI.Error.Init(MMessage, 18, GBasicFile.EBasicFile.EErrSetAttr, EErrorLevel.EELWarning, "GBasicFile", "SetHidden", mvarPath, Err.Description, Err.Number, "")
+        GBI.Error.Init(MMessage, EGBDomain.EGBDBasicFile, GBasicFile.EBasicFile.EErrSetAttr, EErrorLevel.EELWarning, "GBasicFile", "SetHidden", mvarPath, Err.Description, Err.Number, "")
         SetHidden = False
     End Function
     '/**
@@ -342,7 +342,7 @@ L0:
         SetAttr(mvarPath, (GetAttr(mvarPath) And Not vbSystem) Or IIf(System, vbSystem, 0))
         Return True
 L0:
-        GBI.Error.Init(MMessage, 18, GBasicFile.EBasicFile.EErrSetAttr, EErrorLevel.EELWarning, "GBasicFile", "SetSystem", mvarPath, Err.Description, Err.Number, "")
+        GBI.Error.Init(MMessage, EGBDomain.EGBDBasicFile, GBasicFile.EBasicFile.EErrSetAttr, EErrorLevel.EELWarning, "GBasicFile", "SetSystem", mvarPath, Err.Description, Err.Number, "")
         SetSystem = False
     End Function
     '/**
@@ -354,7 +354,7 @@ L0:
         SetAttr(mvarPath, (GetAttr(mvarPath) And Not vbArchive) Or IIf(Archive, vbArchive, 0))
         Return True
 L0:
-        GBI.Error.Init(MMessage, 18, GBasicFile.EBasicFile.EErrSetAttr, EErrorLevel.EELWarning, "GBasicFile", "SetArchive", mvarPath, Err.Description, Err.Number, "")
+        GBI.Error.Init(MMessage, EGBDomain.EGBDBasicFile, GBasicFile.EBasicFile.EErrSetAttr, EErrorLevel.EELWarning, "GBasicFile", "SetArchive", mvarPath, Err.Description, Err.Number, "")
         SetArchive = False
     End Function
     '/**

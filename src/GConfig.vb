@@ -244,7 +244,7 @@ Public Class GConfig
         End If
 
         If Not R Then
-            GBI.Error.Init(MMessage, 8, 0, GDeclaration.EErrorLevel.EELWarning, "GConfig", "WriteString", "[" & Section & "] " & Key & " - " & Value, "", 0, "")
+            GBI.Error.Init(MMessage, EGBDomain.EGBDGConfig, ELabel.EWriteString, GDeclaration.EErrorLevel.EELWarning, "GConfig", "WriteString", "[" & Section & "] " & Key & " - " & Value, "", 0, "")
         End If
         Return R
     End Function
@@ -476,7 +476,7 @@ Public Class GConfig
         ' logged.
         If Not success Then
             Value = ""
-            GBI.Error.Init(GGlobal.MMessage, 8, 1, GDeclaration.EErrorLevel.EELWarning, "GConfig", "ReadString", Me.mvarName & vbNewLine & "[" & Section & "] " & Key, "", 0, "")
+            GBI.Error.Init(GGlobal.MMessage, EGBDomain.EGBDGConfig, ELabel.EReadString, GDeclaration.EErrorLevel.EELWarning, "GConfig", "ReadString", Me.mvarName & vbNewLine & "[" & Section & "] " & Key, "", 0, "")
         End If
         Return success
 
@@ -527,7 +527,7 @@ Public Class GConfig
 
         If Not success Then
             Value = ""
-            GBI.Error.Init(GGlobal.MMessage, 8, 1, GDeclaration.EErrorLevel.EELWarning, "GConfig", "ReadString", Me.mvarName & vbNewLine & "[" & Section & "] " & Key, "", 0, "")
+            GBI.Error.Init(GGlobal.MMessage, EGBDomain.EGBDGConfig, ELabel.EReadString, GDeclaration.EErrorLevel.EELWarning, "GConfig", "ReadString", Me.mvarName & vbNewLine & "[" & Section & "] " & Key, "", 0, "")
         End If
         Return success
     End Function
@@ -867,7 +867,7 @@ Public Class GConfig
             Return Res
         Catch ex As Exception
             If f IsNot Nothing Then f.Close()
-            GBI.Error.Init(GGlobal.MMessage, 8, 1, GDeclaration.EErrorLevel.EELWarning, "GConfig", "ReadSection", Me.mvarName, Err.Description, Err.Number, "")
+            GBI.Error.Init(GGlobal.MMessage, EGBDomain.EGBDGConfig, ELabel.EReadString, GDeclaration.EErrorLevel.EELWarning, "GConfig", "ReadSection", Me.mvarName, Err.Description, Err.Number, "")
             Return False
         End Try
     End Function

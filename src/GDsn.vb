@@ -191,7 +191,7 @@ Public Class GDsn
 
         ' Res is the Integer result read as Boolean, so any nonzero value counts as success.
         If Not Res Then
-            GBI.Error.Init(MMessage, 15, 0, GDeclaration.EErrorLevel.EELWarning, "GDsn", "WriteDSN", mvarName)
+            GBI.Error.Init(MMessage, EGBDomain.EGBDGdsn, EGdsn.ErrWriteDsn, GDeclaration.EErrorLevel.EELWarning, "GDsn", "WriteDSN", mvarName)
             Return False
         Else
             Return True
@@ -225,7 +225,7 @@ Public Class GDsn
         End Select
 
         If Not Success Then
-            GBI.Error.Init(MMessage, 15, 0, GDeclaration.EErrorLevel.EELWarning, "GDsn", "Delete", mvarName)
+            GBI.Error.Init(MMessage, EGBDomain.EGBDGdsn, EGdsn.ErrWriteDsn, GDeclaration.EErrorLevel.EELWarning, "GDsn", "Delete", mvarName)
         End If
 
         Delete = Success

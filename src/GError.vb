@@ -16,8 +16,8 @@ Public Class GError
     End Enum
 
     ''' <summary>
-    ''' Codes of the database domain, also passed as ErrNumber: IsDuplicateKeyError reads 3 and
-    ''' IsForeignKeyViolationError 4 or 5. GMDBAbstractAdo's own codes 0, 7, 10 and 14 share the
+    ''' Codes of the database domain, also passed as ErrNumber, which IsDuplicateKeyError and
+    ''' IsForeignKeyViolationError read. GMDBAbstractAdo's own codes 0, 7, 10 and 14 share the
     ''' domain.
     ''' </summary>
     Public Enum EDatabase
@@ -48,7 +48,7 @@ Public Class GError
 
     Public ReadOnly Property IsDuplicateKeyError() As Boolean
         Get
-            Return ErrNumber = 3
+            Return ErrNumber = EDatabase.EDB_WARNING_INDEX_EXISTS
         End Get
     End Property
 
@@ -56,7 +56,7 @@ Public Class GError
         Get
             'can be deleted or update table violating a foreign key
             'example: tblValidTickets <-- tblTickets
-            Return ErrNumber = 4 Or ErrNumber = 5
+            Return ErrNumber = EDatabase.EDB_WARNING_RELATED_RECORDS Or ErrNumber = EDatabase.EDB_WARNING_CONSTRAINT_ERROR
         End Get
     End Property
 

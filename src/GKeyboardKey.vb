@@ -118,29 +118,29 @@ Public Class GKeyboardKey
     Select Case Me.Key
       Case "Delete"
         _unicodeKey = "U+007F"
-        ' Labels come from message group 23, indexed by ELabel, so ELabel values must stay aligned
-        ' with that group's entries.
-        _label = GGlobal.MMessage.FindMessage(23, ELabel.EDelete)
+        ' Labels come from message domain EGBDGKeyboardKey, indexed by ELabel, so ELabel values must
+        ' stay aligned with that domain's entries.
+        _label = GGlobal.MMessage.FindMessage(EGBDomain.EGBDGKeyboardKey, ELabel.EDelete)
 
       Case "Clear"
         _unicodeKey = "U+239A"
-        _label = GGlobal.MMessage.FindMessage(23, ELabel.EClear)
+        _label = GGlobal.MMessage.FindMessage(EGBDomain.EGBDGKeyboardKey, ELabel.EClear)
 
       Case "Space"
         _unicodeKey = "U+" & AscW(" "c).ToString("X4")
-        _label = GGlobal.MMessage.FindMessage(23, ELabel.ESpace)
+        _label = GGlobal.MMessage.FindMessage(EGBDomain.EGBDGKeyboardKey, ELabel.ESpace)
       Case "BackSpace"
         _unicodeKey = "U+0008"
-        _label = GGlobal.MMessage.FindMessage(23, ELabel.EBackSpace)
+        _label = GGlobal.MMessage.FindMessage(EGBDomain.EGBDGKeyboardKey, ELabel.EBackSpace)
 
       Case "CapsLock"
         _unicodeKey = "U+21EA"
-        _label = GGlobal.MMessage.FindMessage(23, ELabel.ECapsLock)
+        _label = GGlobal.MMessage.FindMessage(EGBDomain.EGBDGKeyboardKey, ELabel.ECapsLock)
 
       Case "Decimal"
         ' Decimal sends the same code, U+002E, as a full stop.
         _unicodeKey = "U+002E"
-        _label = GGlobal.MMessage.FindMessage(23, ELabel.EDecimal)
+        _label = GGlobal.MMessage.FindMessage(EGBDomain.EGBDGKeyboardKey, ELabel.EDecimal)
 
       Case "LeftCurlyBracket"
         _unicodeKey = "U+" & AscW("{"c).ToString("X4")

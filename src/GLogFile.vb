@@ -72,7 +72,7 @@ Public Class GLogFile
 
       Return True
     Catch ex As Exception
-      GBI.Error.Init(MMessage, 17, CInt(ELabel.ELogError), GDeclaration.EErrorLevel.EELFATAL, "GLogFile", "Log", m_strFileName, Err.Description, Err.Number, "")
+      GBI.Error.Init(MMessage, EGBDomain.EGBDGLogFile, ELabel.ELogError, GDeclaration.EErrorLevel.EELFATAL, "GLogFile", "Log", m_strFileName, Err.Description, Err.Number, "")
       Return False
     End Try
   End Function
@@ -116,7 +116,7 @@ Public Class GLogFile
       strLog = hFile.ReadToEnd
       hFile.Close()
     Catch ex As Exception
-      GBI.Error.Init(MMessage, 17, CInt(ELabel.ELogError), GDeclaration.EErrorLevel.EELFATAL, "GLogFile", "ShrinkKeepLines", m_strFileName, Err.Description, Err.Number, "")
+      GBI.Error.Init(MMessage, EGBDomain.EGBDGLogFile, ELabel.ELogError, GDeclaration.EErrorLevel.EELFATAL, "GLogFile", "ShrinkKeepLines", m_strFileName, Err.Description, Err.Number, "")
       Return False
     End Try
 
@@ -147,7 +147,7 @@ Public Class GLogFile
       hFile.Flush()
       hFile.Close()
     Catch ex As Exception
-      GBI.Error.Init(MMessage, 17, CInt(ELabel.ELogError), GDeclaration.EErrorLevel.EELFATAL, "GLogFile", "ShrinkKeepLines", m_strFileName, Err.Description, Err.Number, "")
+      GBI.Error.Init(MMessage, EGBDomain.EGBDGLogFile, ELabel.ELogError, GDeclaration.EErrorLevel.EELFATAL, "GLogFile", "ShrinkKeepLines", m_strFileName, Err.Description, Err.Number, "")
       Return False
     End Try
     Return True

@@ -56,7 +56,7 @@ ErrorHandler:
       Select Case Err.Number
         ' VB runtime error numbers: 61 disk full, 53 file not found, 76 path not found.
         Case 61 'Disk pleine
-          GBI.Error.Init(MMessage, 9, CInt(ELabel.ENotEnoughSpace),
+          GBI.Error.Init(MMessage, EGBDomain.EGBDGMCopy, ELabel.ENotEnoughSpace,
                          GDeclaration.EErrorLevel.EELWARNING, "GMCopy", "CopyFile", section, "", 0, "")
         Case 53, 76 ' File or Directory NOT FOUND
           IsAccessible = GBI.FileIsAccessible(SourceFile, False)
@@ -69,7 +69,7 @@ ErrorHandler:
 
         Case Else
           GBI.AnalyzePath(SourceFile, Path, section)
-          GBI.Error.Init(MMessage, 9, CInt(ELabel.ECopyFile),
+          GBI.Error.Init(MMessage, EGBDomain.EGBDGMCopy, ELabel.ECopyFile,
                          GDeclaration.EErrorLevel.EELWARNING, "GMCopy", "CopyFile", section, Err.Description, Err.Number, "")
       End Select
       Return False
@@ -99,7 +99,7 @@ ErrorHandler:
                                 excludeFollowing, compressionFactor, bBatch)
 
     If Not RetCode = 0 Then
-      GBI.Error.Init(MMessage, 9, CInt(ELabel.EZIPFile),
+      GBI.Error.Init(MMessage, EGBDomain.EGBDGMCopy, ELabel.EZIPFile,
                      GDeclaration.EErrorLevel.EELWARNING, "GMCopy", "ZIPFiles", CStr(RetCode), "", 0, "")
       ZIPFiles = False
     End If
@@ -125,7 +125,7 @@ ErrorHandler:
     RetCode = Compress.UnZIPFiles(SourceFile, GBI.Temp, listFile, False, True, Origine, False)
 
     If Not RetCode = 0 Then
-      GBI.Error.Init(MMessage, 9, CInt(ELabel.EUnZipFile),
+      GBI.Error.Init(MMessage, EGBDomain.EGBDGMCopy, ELabel.EUnZipFile,
                      GDeclaration.EErrorLevel.EELWARNING, "GMCopy", "UnZIPInTemp", CStr(RetCode), "", 0, "")
       UnZIPInTemp = False
     Else
@@ -152,8 +152,8 @@ ErrorHandler:
           ' Replaces the read result. A restore is accepted when no season is active or when the
           ' season codes match.
           UnZIPInTemp = GBI.ActiveSeasonCode = "" Or section = GBI.ActiveSeasonCode
-          If Not UnZIPInTemp Then GBI.Error.Init(MMessage, 9,
-                                                 CInt(ELabel.ESeasonNotValid),
+          If Not UnZIPInTemp Then GBI.Error.Init(MMessage, EGBDomain.EGBDGMCopy,
+                                                 ELabel.ESeasonNotValid,
                                                  GDeclaration.EErrorLevel.EELWARNING, "GMCopy", "UnZIPInTemp", "", "", 0, "")
         End If
 
@@ -188,7 +188,7 @@ ErrorHandler:
 
     RetCode = Compress.UnZIPFiles(SourceFile, DestinationPath, listFile, False, True, Origine, False)
     If Not RetCode = 0 Then
-      GBI.Error.Init(MMessage, 9, CInt(ELabel.EUnZipFile),
+      GBI.Error.Init(MMessage, EGBDomain.EGBDGMCopy, ELabel.EUnZipFile,
                      GDeclaration.EErrorLevel.EELWARNING, "GMCopy", "UnZIPFiles", CStr(RetCode), "", 0, "")
       UnZIPFiles = False
     End If

@@ -131,17 +131,17 @@ Public MustInherit Class GMDBAbstractAdo
 
         Catch ex As OdbcException When ex.Errors(0).SQLState = "42000"   'driver's SQL syntax
             OnTraceError(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, "", tmpDate)
-            GBI.Error.Init(MMessage, 5, 14, GDeclaration.EErrorLevel.EELFatal, Me.GetType.Name, System.Reflection.MethodBase.GetCurrentMethod.Name, id, ex.Message, 14, "")
+            GBI.Error.Init(MMessage, GError.EDatabaseMessage.EDatabase, 14, GDeclaration.EErrorLevel.EELFatal, Me.GetType.Name, System.Reflection.MethodBase.GetCurrentMethod.Name, id, ex.Message, 14, "")
             Init = False
             Exit Function
         Catch ex As OleDbException When ex.Errors(0).SQLState = "3031"   'driver's SQL syntax
             OnTraceError(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, "", tmpDate)
-            GBI.Error.Init(MMessage, 5, 14, GDeclaration.EErrorLevel.EELFatal, Me.GetType.Name, System.Reflection.MethodBase.GetCurrentMethod.Name, id, ex.Message, 14, "")
+            GBI.Error.Init(MMessage, GError.EDatabaseMessage.EDatabase, 14, GDeclaration.EErrorLevel.EELFatal, Me.GetType.Name, System.Reflection.MethodBase.GetCurrentMethod.Name, id, ex.Message, 14, "")
             Init = False
             Exit Function
         Catch exp As Exception
             OnTraceError(System.Reflection.MethodBase.GetCurrentMethod.Name, exp, "", tmpDate)
-            GBI.Error.Init(MMessage, 5, 0, GDeclaration.EErrorLevel.EELFatal, Me.GetType.Name, System.Reflection.MethodBase.GetCurrentMethod.Name, id, exp.Message, 0, "")
+            GBI.Error.Init(MMessage, GError.EDatabaseMessage.EDatabase, 0, GDeclaration.EErrorLevel.EELFatal, Me.GetType.Name, System.Reflection.MethodBase.GetCurrentMethod.Name, id, exp.Message, 0, "")
             Init = False
             Exit Function
         End Try
@@ -182,7 +182,7 @@ Public MustInherit Class GMDBAbstractAdo
         Catch iOper As InvalidOperationException When TypeOf iOper.InnerException Is OdbcException AndAlso DirectCast(iOper.InnerException, OdbcException).ErrorCode = -2146232009
             'Multi operation???
             OnTraceError(System.Reflection.MethodBase.GetCurrentMethod.Name, iOper, "", DateTime.Now)
-            GBI.Error.Init(MMessage, 5, 10, GDeclaration.EErrorLevel.EELFATAL, Me.GetType.Name, "BeginTransaction", "", iOper.Message, 10, "")
+            GBI.Error.Init(MMessage, GError.EDatabaseMessage.EDatabase, 10, GDeclaration.EErrorLevel.EELFATAL, Me.GetType.Name, "BeginTransaction", "", iOper.Message, 10, "")
             Return False
         Catch exp As Exception
             If BeginTransationFail Then
@@ -218,7 +218,7 @@ Public MustInherit Class GMDBAbstractAdo
             Exit Function
         Catch iOper As InvalidOperationException When TypeOf iOper.InnerException Is OdbcException AndAlso DirectCast(iOper.InnerException, OdbcException).ErrorCode = -2146232009
             'Multi operation???
-            GBI.Error.Init(MMessage, 5, 10, GDeclaration.EErrorLevel.EELFATAL, Me.GetType.Name, System.Reflection.MethodBase.GetCurrentMethod.Name, "", iOper.Message, 10, "")
+            GBI.Error.Init(MMessage, GError.EDatabaseMessage.EDatabase, 10, GDeclaration.EErrorLevel.EELFATAL, Me.GetType.Name, System.Reflection.MethodBase.GetCurrentMethod.Name, "", iOper.Message, 10, "")
             ' The transaction is dropped on every failure path, so the next BeginTransaction
             ' starts fresh and does not commit a broken one.
             Me.DisposeTransaction()
@@ -414,7 +414,7 @@ Retry:
         Catch ex As Exception
             OnTraceError(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, cmd.CommandText, tmpDate)
 
-            GBI.Error.Init(MMessage, 5, 7, GDeclaration.EErrorLevel.EELFATAL, Me.GetType.Name, System.Reflection.MethodBase.GetCurrentMethod.Name, "", ex.Message & vbCrLf & vbCrLf & cmd.CommandText, 0, "")
+            GBI.Error.Init(MMessage, GError.EDatabaseMessage.EDatabase, 7, GDeclaration.EErrorLevel.EELFATAL, Me.GetType.Name, System.Reflection.MethodBase.GetCurrentMethod.Name, "", ex.Message & vbCrLf & vbCrLf & cmd.CommandText, 0, "")
 
             Throw ex
 
@@ -458,7 +458,7 @@ Retry:
                 GoTo Retry
             End If
             OnTraceError(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, adapter.SelectCommand.CommandText, tmpDate)
-            GBI.Error.Init(MMessage, 5, 7, GDeclaration.EErrorLevel.EELFATAL, Me.GetType.Name, System.Reflection.MethodBase.GetCurrentMethod.Name, "", ex.Message & vbCrLf & vbCrLf & adapter.SelectCommand.CommandText, 0, "")
+            GBI.Error.Init(MMessage, GError.EDatabaseMessage.EDatabase, 7, GDeclaration.EErrorLevel.EELFATAL, Me.GetType.Name, System.Reflection.MethodBase.GetCurrentMethod.Name, "", ex.Message & vbCrLf & vbCrLf & adapter.SelectCommand.CommandText, 0, "")
 
             Throw ex
 

@@ -6,14 +6,14 @@ Public Class GMHelp
 
     'affiche l'ecran d'aide principal => page par defaut
     Public Sub Display(ByRef Hwnd As Integer)
-        ' Command 0 without a topic opens the default page; FileName must be set first.
-        HtmlHelp(Hwnd, FileName, 0, 0)
+        ' HH_DISPLAY_TOPIC without a topic opens the default page; FileName must be set first.
+        HtmlHelp(Hwnd, FileName, HH_DISPLAY_TOPIC, 0)
     End Sub
 
     'affiche l'ecran d'aide sur un sujet precis
     Public Sub DisplayTopic(ByRef Hwnd As Integer, ByRef TopicName As String)
         'commande ouvrant de l'aide html sur un sujet precis
-        htmlHelpTopic(Hwnd, FileName, 0, TopicName)
+        htmlHelpTopic(Hwnd, FileName, HH_DISPLAY_TOPIC, TopicName)
 
     End Sub
 End Class

@@ -1,6 +1,6 @@
 Public Class GRegistry
     ''' <summary>
-    ''' Values are 0, 1, 2; the read methods pass literal 2, equal to EerrReadString.
+    ''' Values are 0, 1, 2, the message codes of the registry's domain.
     ''' </summary>
     Private Enum EGregistry
         ErrWriteString
@@ -23,19 +23,19 @@ Public Class GRegistry
 
         Ret = True
 
-        If Me.Hkey = 0 Then Ret = False
+        If Me.Hkey = GDeclaration.HKEY_REGISTRY.HKEY_NONE Then Ret = False
 
         If Ret = True Then
-            ' Access mask 1 opens the key read-only and fails if the key is missing.
-            If RegOpenKeyEx(Me.Hkey, Me.Path, 0, 1, Hkey) = 0 Then
+            ' KEY_QUERY_VALUE opens the key read-only and fails if the key is missing.
+            If RegOpenKeyEx(Me.Hkey, Me.Path, 0, KEY_QUERY_VALUE, Hkey) = 0 Then
                 ' Sizing call: Cpt receives the byte count of the data, with no terminator to drop;
-                ' 0 means missing or empty. Type 3 is REG_BINARY.
-                RegQueryValueEx(Hkey, Key, 0, 3, 0, Cpt)
+                ' 0 means missing or empty.
+                RegQueryValueEx(Hkey, Key, 0, REG_BINARY, 0, Cpt)
                 If Cpt < 1 Then
                     Ret = False
                 Else
                     RetStr = New String(" "c, Cpt + 1)
-                    RegQueryValueEx(Hkey, Key, 0, 3, RetStr, Cpt)
+                    RegQueryValueEx(Hkey, Key, 0, REG_BINARY, RetStr, Cpt)
                     Value = Left(RetStr, Cpt)
                 End If
                 RegCloseKey(Hkey)
@@ -45,7 +45,7 @@ Public Class GRegistry
         End If
 
         If Ret = False Then
-            GGlobal.GBI.Error.Init(MMessage, 16, 2, GDeclaration.EErrorLevel.EELWarning, "GRegistry", "ReadBinary", Me.Path + "\" + Key, "", 0, "")
+            GGlobal.GBI.Error.Init(MMessage, EGBDomain.EGBDGRegistry, EGregistry.EerrReadString, GDeclaration.EErrorLevel.EELWarning, "GRegistry", "ReadBinary", Me.Path + "\" + Key, "", 0, "")
         End If
 
         ReadBinary = Ret
@@ -58,16 +58,15 @@ Public Class GRegistry
         Ret = True
 
         ' A zero root key means not initialised; the read fails and a warning is logged.
-        If Me.Hkey = 0 Then Ret = False
+        If Me.Hkey = GDeclaration.HKEY_REGISTRY.HKEY_NONE Then Ret = False
 
         If Ret = True Then
-            ' Access mask 1 opens the key read-only and fails if the key is missing.
-            If RegOpenKeyEx(Me.Hkey, Me.Path, 0, 1, Hkey) = 0 Then
+            ' KEY_QUERY_VALUE opens the key read-only and fails if the key is missing.
+            If RegOpenKeyEx(Me.Hkey, Me.Path, 0, KEY_QUERY_VALUE, Hkey) = 0 Then
                 Test = 4
                 If RegQueryValueEx(Hkey, Key, 0, RegType, RetLong, Test) = 0 Then
-                    ' Type 4 is REG_DWORD; other types leave Value unchanged but still return
-                    ' True.
-                    If RegType = 4 Then Value = RetLong
+                    ' Types other than REG_DWORD leave Value unchanged but still return True.
+                    If RegType = REG_DWORD Then Value = RetLong
                 Else
                     Ret = False
                 End If
@@ -81,7 +80,7 @@ Public Class GRegistry
 
         'display error for the Read
         If Ret = False Then
-            GGlobal.GBI.Error.Init(MMessage, 16, 2, GDeclaration.EErrorLevel.EELWarning, "GRegistry", "ReadLong", Me.Path + "\" + Key, "", 0, "")
+            GGlobal.GBI.Error.Init(MMessage, EGBDomain.EGBDGRegistry, EGregistry.EerrReadString, GDeclaration.EErrorLevel.EELWarning, "GRegistry", "ReadLong", Me.Path + "\" + Key, "", 0, "")
         End If
 
         ReadLong = Ret
@@ -93,19 +92,19 @@ Public Class GRegistry
 
         Ret = True
 
-        If Me.Hkey = 0 Then Ret = False
+        If Me.Hkey = GDeclaration.HKEY_REGISTRY.HKEY_NONE Then Ret = False
 
         If Ret = True Then
             ' RegCreateKey creates a missing key, so reading can leave an empty key behind.
             If RegCreateKey(Me.Hkey, Me.Path, Hkey) = 0 Then
                 ' Sizing call: Cpt receives the byte count including the terminating null; below 2
                 ' means missing or empty.
-                RegQueryValueEx(Hkey, Key, 0, 1, 0, Cpt)
+                RegQueryValueEx(Hkey, Key, 0, REG_SZ, 0, Cpt)
                 If Cpt < 2 Then
                     Ret = False
                 Else
                     RetStr = New String(" "c, Cpt + 1)
-                    RegQueryValueEx(Hkey, Key, 0, 1, RetStr, Cpt)
+                    RegQueryValueEx(Hkey, Key, 0, REG_SZ, RetStr, Cpt)
                     ' Drops the terminator: "abc" gives Cpt 4, and Left keeps 3 characters.
                     RetStr = Left(RetStr, Cpt - 1)
                     Value = RetStr
@@ -118,7 +117,7 @@ Public Class GRegistry
 
         'display error for the Read
         If Ret = False Then
-            GGlobal.GBI.Error.Init(MMessage, 16, 2, GDeclaration.EErrorLevel.EELWarning, "GRegistry", "ReadString", Me.Path + "\" + Key, "", 0, "")
+            GGlobal.GBI.Error.Init(MMessage, EGBDomain.EGBDGRegistry, EGregistry.EerrReadString, GDeclaration.EErrorLevel.EELWarning, "GRegistry", "ReadString", Me.Path + "\" + Key, "", 0, "")
         End If
 
         ReadString = Ret
@@ -129,7 +128,7 @@ Public Class GRegistry
 
         Ret = True
 
-        If Me.Hkey = 0 Then Ret = False
+        If Me.Hkey = GDeclaration.HKEY_REGISTRY.HKEY_NONE Then Ret = False
 
         If Ret = True Then
 
@@ -139,9 +138,8 @@ Public Class GRegistry
                 'comment cela pourrait il foirer?
                 Ret = False
             Else
-                ' Type 1 is REG_SZ; size Len + 1 includes the terminating null. Nonzero results
-                ' mean failure.
-                If RegSetValueEx(Hkey, Key, 0, 1, Value, Len(Value) + 1) Then
+                ' Size Len + 1 includes the terminating null. Nonzero results mean failure.
+                If RegSetValueEx(Hkey, Key, 0, REG_SZ, Value, Len(Value) + 1) Then
                     'ou ici
                     Ret = False
                 End If
@@ -151,7 +149,7 @@ Public Class GRegistry
 
         ' Failures are logged as warnings, never raised; callers must check the returned Boolean.
         If Ret = False Then
-            GGlobal.GBI.Error.Init(MMessage, 16, EGregistry.ErrWriteString, GDeclaration.EErrorLevel.EELWarning, "GRegistry", "WriteString", Me.Path + "\" + Key, "", 0, "")
+            GGlobal.GBI.Error.Init(MMessage, EGBDomain.EGBDGRegistry, EGregistry.ErrWriteString, GDeclaration.EErrorLevel.EELWarning, "GRegistry", "WriteString", Me.Path + "\" + Key, "", 0, "")
         End If
 
         WriteString = Ret
@@ -162,7 +160,7 @@ Public Class GRegistry
 
         Ret = True
 
-        If Me.Hkey = 0 Then Ret = False
+        If Me.Hkey = GDeclaration.HKEY_REGISTRY.HKEY_NONE Then Ret = False
 
         If Ret = True Then
 
@@ -181,7 +179,7 @@ Public Class GRegistry
         End If
 
         If Ret = False Then
-            GGlobal.GBI.Error.Init(MMessage, 16, EGregistry.EErrDelete, GDeclaration.EErrorLevel.EELWarning, "GRegistry", "Delete", Me.Path + "\" + Key, "", 0, "")
+            GGlobal.GBI.Error.Init(MMessage, EGBDomain.EGBDGRegistry, EGregistry.EErrDelete, GDeclaration.EErrorLevel.EELWarning, "GRegistry", "Delete", Me.Path + "\" + Key, "", 0, "")
         End If
 
         Delete = Ret

@@ -434,7 +434,7 @@ ErrHandler:
         ' Only removable drives are prompted and tested; any other drive returns True at once.
         If DriveType() = GDeclaration.EDriveType.REMOVABLE Then
             If alwaysAskDisk Then
-                r = MsgBox(MMessage.FindMessage(12, Errors.EmsgInsertDisk) & " " & UCase(Left(mvarValue, 1)), MsgBoxStyle.OkCancel, MMessage.FindMessage(12, Errors.EmsgInsertDiskTitle))
+                r = MsgBox(MMessage.FindMessage(EGBDomain.EGBDGDrive, Errors.EmsgInsertDisk) & " " & UCase(Left(mvarValue, 1)), MsgBoxStyle.OkCancel, MMessage.FindMessage(EGBDomain.EGBDGDrive, Errors.EmsgInsertDiskTitle))
                 bRet = (r <> MsgBoxResult.Cancel)
             End If
 
@@ -444,7 +444,7 @@ ErrHandler:
                     ' inserted.
                     GetDiskSpace()
                     bRet = (mvarSize <> 0)
-                    If Not bRet Then r = MsgBox(MMessage.FindMessage(12, Errors.EmsgInsertDisk) & " " & UCase(Left(mvarValue, 1)), MsgBoxStyle.RetryCancel, MMessage.FindMessage(12, Errors.EmsgInsertDiskTitle))
+                    If Not bRet Then r = MsgBox(MMessage.FindMessage(EGBDomain.EGBDGDrive, Errors.EmsgInsertDisk) & " " & UCase(Left(mvarValue, 1)), MsgBoxStyle.RetryCancel, MMessage.FindMessage(EGBDomain.EGBDGDrive, Errors.EmsgInsertDiskTitle))
                 Loop Until (r = MsgBoxResult.Cancel) Or bRet
             End If
 
@@ -456,7 +456,7 @@ ErrHandler:
                 ' Write protection sets its own warning and returns before the not-ready handling
                 ' below.
                 If Not bRet Then
-                    GBI.Error.Init(MMessage, 12, Errors.EmsgDriveWriteProtected, GDeclaration.EErrorLevel.EELWarning, "GDrive", "IsAccessible")
+                    GBI.Error.Init(MMessage, EGBDomain.EGBDGDrive, Errors.EmsgDriveWriteProtected, GDeclaration.EErrorLevel.EELWarning, "GDrive", "IsAccessible")
                     GBI.Error.Info = mvarValue
                     IsAccessible = False
                     Exit Function
@@ -466,9 +466,9 @@ ErrHandler:
 
         If Not bRet Then
             If canceled Then
-                GBI.Error.Init(MMessage, 12, Errors.EmsgCanceled, GDeclaration.EErrorLevel.EELWarning, "GDrive", "IsAccessible")
+                GBI.Error.Init(MMessage, EGBDomain.EGBDGDrive, Errors.EmsgCanceled, GDeclaration.EErrorLevel.EELWarning, "GDrive", "IsAccessible")
             Else
-                GBI.Error.Init(MMessage, 12, Errors.EmsgDriveNotReady, GDeclaration.EErrorLevel.EELWarning, "GDrive", "IsAccessible")
+                GBI.Error.Init(MMessage, EGBDomain.EGBDGDrive, Errors.EmsgDriveNotReady, GDeclaration.EErrorLevel.EELWarning, "GDrive", "IsAccessible")
                 GBI.Error.Info = mvarValue
             End If
         End If

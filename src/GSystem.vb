@@ -10,7 +10,7 @@ Public Class GSystem
     ''' Message domain passed to message lookups and error reports; the EMsg values are message
     ''' numbers within it.
     ''' </summary>
-    Private Const MyDomain As Short = 19
+    Private Const MyDomain As Short = EGBDomain.EGBDGInfo
     '--- Api Declarations
     Private Const WM_CLOSE As Integer = &H10
 

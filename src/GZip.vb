@@ -13,7 +13,7 @@ Public Class GZip
     Event UnZipRenameCallback(ByRef ItemName As String, ByRef iDate As Integer, ByRef iTime As Integer, ByRef lAttrib As Integer, ByRef OrigItemName As String, ByRef rc As Integer)
 
     ''' <summary>
-    ''' Each member's value is passed as the message index within group 11, so reordering or
+    ''' Each member's value is passed as the message index within EGBDGUnZip, so reordering or
     ''' inserting members changes which localized text is shown.
     ''' </summary>
     Private Enum EUnZipMessage
@@ -30,7 +30,7 @@ Public Class GZip
     End Enum
 
     ''' <summary>
-    ''' Each member's value is the message index within group 10, so the member order must stay
+    ''' Each member's value is the message index within EGBDGZip, so the member order must stay
     ''' aligned with that group.
     ''' </summary>
     Private Enum EZipMessage
@@ -56,7 +56,7 @@ Public Class GZip
     Private Sub initZIPCmdStruct()
 
         If dZip Is Nothing Then dZip = New DZACTXLib.dzactxctrlClass
-        dZip.ActionDZ = 0         'ZIP no action
+        dZip.ActionDZ = NO_ACTION         'ZIP no action
         dZip.AddCommentFlag = False           'Do not add comment 
         dZip.AfterDateFlag = False              'Ignore the After Date stuff
         dZip.AllQuiet = False                    'Do not suppress "No File"
@@ -99,7 +99,7 @@ Public Class GZip
     ''' </summary>
     Private Sub initUNZIPCmdStruct()
         If dUnZip Is Nothing Then dUnZip = New DUZACTXLib.duzactxctrlClass
-        dUnZip.ActionDZ = 0         'UNZIP No Action
+        dUnZip.ActionDZ = NO_ACTION         'UNZIP No Action
         dUnZip.BackgroundProcessFlag = False          'Essentially ignore the showstopper
         dUnZip.ConvertLFtoCRLFFlag = False               'do not convert LF to CRLF
         dUnZip.DecryptCode = ""                                  'no decryption code
@@ -168,8 +168,8 @@ Public Class GZip
         dZip.IncludeSysandHiddenFlag = True
         dZip.CompressionFactor = compressionFactor
 
-        ' 1 stores paths relative to the item list, 0 stores them without.
-        dZip.ZipSubOptions = IIf(withRelativePath = True, 1, 0)
+        ' ZSO_RELATIVEPATHFLAG stores paths relative to the item list, 0 stores them without.
+        dZip.ZipSubOptions = IIf(withRelativePath = True, ZSO_RELATIVEPATHFLAG, 0)
 
         dZip.IncludeFollowing = includeFollowing
         ' An empty filter string turns the filter off, not into "match nothing".
@@ -180,8 +180,8 @@ Public Class GZip
         'set message callback
         dZip.MessageCallbackFlag = 1
 
-        ' &H8000S enables multi-volume archives, and 0 keeps them off as in the reset.
-        dZip.MultiVolumeControl = IIf(multiVolume = True, &H8000S, 0)
+        ' MV_USEMULTI enables multi-volume archives, and 0 keeps them off as in the reset.
+        dZip.MultiVolumeControl = IIf(multiVolume = True, MV_USEMULTI, 0)
         ' In batch mode prompts and "No File" messages are suppressed.
         dZip.AllQuiet = bBatch
         dZip.AddCommentFlag = True
@@ -190,7 +190,7 @@ Public Class GZip
         dZip.ItemList = szItems
         dZip.RecurseFlag = Recurse
         ' ActionDZ is set last, after every option. ErrorCode is read straight after it.
-        dZip.ActionDZ = 4
+        dZip.ActionDZ = ZIP_ADD
 
         ZIPFiles = dZip.ErrorCode
     End Function
@@ -207,7 +207,7 @@ Public Class GZip
         dUnZip.MessageCallbackFlag = 1
         dUnZip.ZipFile = szUnZIP
         dUnZip.AllQuiet = bBatch
-        dUnZip.ActionDZ = 1
+        dUnZip.ActionDZ = UNZIP_COUNTALLZIPMEMBERS
         ' Stop at the first step that reports an error. The error code returned is that step's
         ' code.
         If dUnZip.ErrorCode = 0 Then
@@ -219,14 +219,14 @@ Public Class GZip
             dUnZip.RecurseFlag = True
             dUnZip.NoDirectoryNamesFlag = Recurse
             dUnZip.OverwriteFlag = OverWrite
-            dUnZip.ActionDZ = 8
+            dUnZip.ActionDZ = UNZIP_EXTRACT
             If dUnZip.ErrorCode = 0 Then
-                ' Step 5 yields ReturnCount. It must be copied to UnZIPStringSize before step 6
-                ' fills ReturnString, as in GetComment.
-                dUnZip.ActionDZ = 5
+                ' UNZIP_GETCOMMENTSIZE yields ReturnCount. It must be copied to UnZIPStringSize
+                ' before UNZIP_GETCOMMENT fills ReturnString, as in GetComment.
+                dUnZip.ActionDZ = UNZIP_GETCOMMENTSIZE
                 If dUnZip.ErrorCode = 0 Then
                     dUnZip.UnZIPStringSize = dUnZip.ReturnCount
-                    dUnZip.ActionDZ = 6
+                    dUnZip.ActionDZ = UNZIP_GETCOMMENT
                     ' Root receives the comment written by ZIPFiles. It is left unchanged if
                     ' a step failed.
                     If dUnZip.ErrorCode = 0 Then Root = dUnZip.ReturnString
@@ -238,83 +238,83 @@ Public Class GZip
 
 
     ''' <summary>
-    ''' Only MsgID 13 is handled, and all other messages keep the control's own text. For each
+    ''' Only MSGID_CHANGE is handled, and all other messages keep the control's own text. For each
     ''' listed p1 code, sz1 is replaced with the localized text and rc is set to 0. Unlisted codes
     ''' keep the default text.
     ''' </summary>
     Private Sub dUnZip_UnZipMessageCallback(ByRef MsgID As Integer, ByRef mbType As Integer, ByRef p1 As Integer, ByRef p2 As Integer, ByRef sz1 As String, ByRef sz2 As String, ByRef rc As Integer) Handles dUnZip.UnZipMessageCallback
         Select Case MsgID
-            Case 13
+            Case MSGID_CHANGE
                 Select Case p1
-                    Case 66
-                        sz1 = GGlobal.MMessage.FindMessage(11, EUnZipMessage.EUnZMError) + " :"
+                    Case IDS_DYN_UNERROR
+                        sz1 = GGlobal.MMessage.FindMessage(EGBDomain.EGBDGUnZip, EUnZipMessage.EUnZMError) + " :"
                         rc = 0
-                    Case 24
-                        sz1 = GGlobal.MMessage.FindMessage(11, EUnZipMessage.EUnZMError_9)
+                    Case IDS_UNZIPERROR_9
+                        sz1 = GGlobal.MMessage.FindMessage(EGBDomain.EGBDGUnZip, EUnZipMessage.EUnZMError_9)
                         rc = 0
-                    Case 102
-                        sz1 = GGlobal.MMessage.FindMessage(11, EUnZipMessage.EUnZMNoValidZipFile)
+                    Case IDS_NOVALIDZIPFILE
+                        sz1 = GGlobal.MMessage.FindMessage(EGBDomain.EGBDGUnZip, EUnZipMessage.EUnZMNoValidZipFile)
                         rc = 0
-                    Case 7
-                        sz1 = GGlobal.MMessage.FindMessage(11, EUnZipMessage.EUnZMVLastDisk)
+                    Case IDS_UNMVLASTDISK
+                        sz1 = GGlobal.MMessage.FindMessage(EGBDomain.EGBDGUnZip, EUnZipMessage.EUnZMVLastDisk)
                         rc = 0
                     ' Three codes share one localized request text.
-                    Case 13, 14, 69
-                        sz1 = GGlobal.MMessage.FindMessage(11, EUnZipMessage.EUnZMRequest)
+                    Case IDS_DYN_UNALERT, IDS_DYN_UNWARN, IDS_DYN_UNREQUEST
+                        sz1 = GGlobal.MMessage.FindMessage(EGBDomain.EGBDGUnZip, EUnZipMessage.EUnZMRequest)
                         rc = 0
-                    Case 3
-                        sz1 = GGlobal.MMessage.FindMessage(11, EUnZipMessage.EUnZMVNextDisk)
+                    Case IDS_UNMVNEXTDISK
+                        sz1 = GGlobal.MMessage.FindMessage(EGBDomain.EGBDGUnZip, EUnZipMessage.EUnZMVNextDisk)
                         rc = 0
-                    Case 64
-                        sz1 = GGlobal.MMessage.FindMessage(11, EUnZipMessage.EUnZMError_49)
+                    Case IDS_UNZIPERROR_49
+                        sz1 = GGlobal.MMessage.FindMessage(EGBDomain.EGBDGUnZip, EUnZipMessage.EUnZMError_49)
                         rc = 0
-                    Case 2
-                        sz1 = GGlobal.MMessage.FindMessage(11, EUnZipMessage.EUnZMMVFirstDisk)
+                    Case IDS_UNMVFIRSTDISK
+                        sz1 = GGlobal.MMessage.FindMessage(EGBDomain.EGBDGUnZip, EUnZipMessage.EUnZMMVFirstDisk)
                         rc = 0
-                    Case 4
-                        sz1 = GGlobal.MMessage.FindMessage(11, EUnZipMessage.EUnZMVDiskOfDisk)
+                    Case IDS_UNMVDISKOFDISK
+                        sz1 = GGlobal.MMessage.FindMessage(EGBDomain.EGBDGUnZip, EUnZipMessage.EUnZMVDiskOfDisk)
                         rc = 0
-                    Case 65
-                        sz1 = GGlobal.MMessage.FindMessage(11, EUnZipMessage.EUnZMDiskKull)
+                    Case IDS_UNZIPERROR_50
+                        sz1 = GGlobal.MMessage.FindMessage(EGBDomain.EGBDGUnZip, EUnZipMessage.EUnZMDiskKull)
                         rc = 0
-                    Case 5, 6, 67, 68
+                    Case IDS_UNMVWIPEERROR, IDS_UNMVBADFIRSTDISK, IDS_DYN_UNRESPONSE, IDS_OVERWRITE
                         'keep the default message
                 End Select
         End Select
     End Sub
 
     ''' <summary>
-    ''' Same scheme as the unzip handler, using message group 10. p1 codes not listed keep the
+    ''' Same scheme as the unzip handler, using message domain EGBDGZip. p1 codes not listed keep the
     ''' control's text.
     ''' </summary>
     Private Sub dZip_ZipMessageCallback(ByRef MsgID As Integer, ByRef mbType As Integer, ByRef p1 As Integer, ByRef p2 As Integer, ByRef sz1 As String, ByRef sz2 As String, ByRef rc As Integer) Handles dZip.ZipMessageCallback
         Select Case MsgID
-            Case 13
+            Case MSGID_CHANGE
                 Select Case p1
-                    Case 106
-                        sz1 = GGlobal.MMessage.FindMessage(10, EZipMessage.EZMRequest)
+                    Case IDS_DYN_REQUEST
+                        sz1 = GGlobal.MMessage.FindMessage(EGBDomain.EGBDGZip, EZipMessage.EZMRequest)
                         rc = 0
-                    Case 107
-                        sz1 = GGlobal.MMessage.FindMessage(10, EZipMessage.EZMError)
+                    Case IDS_DYN_ERROR
+                        sz1 = GGlobal.MMessage.FindMessage(EGBDomain.EGBDGZip, EZipMessage.EZMError)
                         rc = 0
-                    Case 512
-                        sz1 = GGlobal.MMessage.FindMessage(10, EZipMessage.EZMMVFirstDisk)
+                    Case IDS_MVFIRSTDISK
+                        sz1 = GGlobal.MMessage.FindMessage(EGBDomain.EGBDGZip, EZipMessage.EZMMVFirstDisk)
                         rc = 0
-                    Case 265
-                        sz1 = GGlobal.MMessage.FindMessage(10, EZipMessage.EZMError_9)
+                    Case IDS_ZIPERROR_9
+                        sz1 = GGlobal.MMessage.FindMessage(EGBDomain.EGBDGZip, EZipMessage.EZMError_9)
                         rc = 0
-                    Case 259
-                        sz1 = GGlobal.MMessage.FindMessage(10, EZipMessage.EZMError_3)
+                    Case IDS_ZIPERROR_3
+                        sz1 = GGlobal.MMessage.FindMessage(EGBDomain.EGBDGZip, EZipMessage.EZMError_3)
                         rc = 0
-                    Case 271
-                        sz1 = GGlobal.MMessage.FindMessage(10, EZipMessage.EZMError_15)
+                    Case IDS_ZIPERROR_15
+                        sz1 = GGlobal.MMessage.FindMessage(EGBDomain.EGBDGZip, EZipMessage.EZMError_15)
                         rc = 0
                     ' Both codes map to the same disk prompt text.
-                    Case 513, 514
-                        sz1 = GGlobal.MMessage.FindMessage(10, EZipMessage.EZMDisk)
+                    Case IDS_MVNEXTDISK, IDS_MVDISKOFDISK
+                        sz1 = GGlobal.MMessage.FindMessage(EGBDomain.EGBDGZip, EZipMessage.EZMDisk)
                         rc = 0
-                    Case 270
-                        sz1 = GGlobal.MMessage.FindMessage(10, EZipMessage.EZMError_14)
+                    Case IDS_ZIPERROR_14
+                        sz1 = GGlobal.MMessage.FindMessage(EGBDomain.EGBDGZip, EZipMessage.EZMError_14)
                         rc = 0
                 End Select
         End Select
@@ -327,12 +327,12 @@ Public Class GZip
     Function GetComment(ByRef FileName As String, ByRef Comment As String) As Boolean
         If dUnZip Is Nothing Then dUnZip = New DUZACTXLib.duzactxctrlClass
         dUnZip.ZipFile = FileName
-        dUnZip.ActionDZ = 5
-        ' The size from step 5 must be set before step 6 reads the string.
+        dUnZip.ActionDZ = UNZIP_GETCOMMENTSIZE
+        ' The size must be set before UNZIP_GETCOMMENT reads the string.
         dUnZip.UnZIPStringSize = dUnZip.ReturnCount
         GetComment = (dUnZip.ErrorCode = 0)
         If GetComment Then
-            dUnZip.ActionDZ = 6
+            dUnZip.ActionDZ = UNZIP_GETCOMMENT
             GetComment = (dUnZip.ErrorCode = 0)
         End If
         If GetComment Then
