@@ -65,7 +65,7 @@ Public Class GMDBAdoOdbc
             ' Only the first error entry decides the category, even when the driver reports
             ' several.
             nativerror = CType(ex, Data.Odbc.OdbcException).Errors.Item(0).NativeError
-            strError = "[" & CStr(nativerror) & "]" & vbCrLf & CStr(ex.Message) & vbCrLf & vbCrLf & query
+            strError = "[" & CStr(nativerror) & "]" & vbCrLf & ex.Message & vbCrLf & vbCrLf & query
             ' Only native code -1022 becomes a deadlock warning here; every other ODBC code on a
             ' read is fatal.
             If nativerror = -1022 Then
@@ -88,7 +88,7 @@ Public Class GMDBAdoOdbc
             Dim strError As String
 
             nativerror = ex.Errors.Item(0).NativeError
-            strError = "[" & CStr(nativerror) & "]" & vbCrLf & CStr(ex.Message) & vbCrLf & vbCrLf & query
+            strError = "[" & CStr(nativerror) & "]" & vbCrLf & ex.Message & vbCrLf & vbCrLf & query
 
             ' Both negative and positive native codes are listed so that one warning covers
             ' several drivers behind ODBC. Only the listed codes are downgraded to warnings; every
@@ -237,7 +237,7 @@ Public Class GMDBAdoOleDb
                 nativerror = ex.Errors.Item(1).NativeError
             End If
 
-            strError = "[" & CStr(nativerror) & "]" & vbCrLf & CStr(ex.Message) & vbCrLf & vbCrLf & query
+            strError = "[" & CStr(nativerror) & "]" & vbCrLf & ex.Message & vbCrLf & vbCrLf & query
 
             ' Each case pairs a large negative code with small positive ones so that different
             ' back ends land in the same warning. A code not listed becomes a fatal
@@ -383,7 +383,7 @@ Public Class GMDBAdoSql
             ' SqlClient exposes the server error through Number rather than NativeError. Only the
             ' first error is examined.
             nativerror = ex.Errors.Item(0).Number
-            strError = "[" & CStr(nativerror) & "]" & vbCrLf & CStr(ex.Message) & vbCrLf & vbCrLf & query
+            strError = "[" & CStr(nativerror) & "]" & vbCrLf & ex.Message & vbCrLf & vbCrLf & query
 
             Select Case nativerror
                 Case 2601, 2627

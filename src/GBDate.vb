@@ -537,19 +537,19 @@ Public Class GBDate
 		' Truncating both dates first makes the count depend only on the leading units, e.g. 10:59
 		' to 11:01 is one hour instead of zero; other intervals pass through unchanged.
 		Select Case interval
-			Case interval.Day
+			Case DateInterval.Day
 				date1 = StartOfDay(date1)
 				date2 = StartOfDay(date2)
-			Case interval.Hour
+			Case DateInterval.Hour
 				date1 = StartOfDay(date1).AddHours(date1.Hour)
 				date2 = StartOfDay(date2).AddHours(date2.Hour)
-			Case interval.Minute
+			Case DateInterval.Minute
 				date1 = StartOfDay(date1).AddHours(date1.Hour).AddMinutes(date1.Minute)
 				date2 = StartOfDay(date2).AddHours(date2.Hour).AddMinutes(date2.Minute)
-			Case interval.Year
+			Case DateInterval.Year
 				date1 = New Date(date1.Year, 1, 1)
 				date2 = New Date(date2.Year, 1, 1)
-			Case interval.Month
+			Case DateInterval.Month
 				date1 = New Date(date1.Year, date1.Month, 1)
 				date2 = New Date(date2.Year, date2.Month, 1)
 		End Select

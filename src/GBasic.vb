@@ -727,8 +727,8 @@ Public Class GBXMLNode
     '*************************************************************************************
     Public Function Load(FileName As String) As Boolean
 
-        Dim MyDom As New XmlDocument
-        MyDom.XmlResolver = Nothing
+        Dim MyDOM As New XmlDocument
+        MyDOM.XmlResolver = Nothing
 
         Try
             MyDOM.Load(FileName)
@@ -777,8 +777,7 @@ Public Class GBXMLNode
 
     Public Property Value As String
         Get
-            Dim returnvalue As String = mvarValue
-            Return returnvalue
+            Return mvarValue
         End Get
         Set(value As String)
             mvarValue = value
@@ -816,7 +815,7 @@ Public Class GCollectionGCodeAndCompany
             ' Pairs sharing the first item's company are merged into one IN list, and the rest go
             ' to a recursive call. Each call removes at least one company, so the recursion ends.
             Dim col As New GCollectionGCodeAndCompany
-            Dim cie As String = CType(Me.Item(1), GCodeAndCompany).CompanyCode
+            Dim cie As String = Me.Item(1).CompanyCode
             For Each C As GCodeAndCompany In Me
                 If (C.CompanyCode = cie) Then
                     col.Add(C, Nothing, Nothing, Nothing)
@@ -885,7 +884,7 @@ Public Class GCollectionGCodeAndCompany
             MakeSQLLimitDiff = ret
         Else
             Dim col As New GCollectionGCodeAndCompany
-            Dim cie As String = CType(Me.Item(1), GCodeAndCompany).CompanyCode
+            Dim cie As String = Me.Item(1).CompanyCode
             For Each C As GCodeAndCompany In Me
                 If (C.CompanyCode = cie) Then
                     col.Add(C, Nothing, Nothing, Nothing)

@@ -240,7 +240,7 @@ Public Class GConfig
             Next
         Else
             ' The system call returns zero on failure.
-            R = (Me.WritePrivateProfileString(Section, Key, Value, mvarName) <> 0)
+            R = (WritePrivateProfileString(Section, Key, Value, mvarName) <> 0)
         End If
 
         If Not R Then
@@ -387,7 +387,7 @@ Public Class GConfig
             Next
         Else
             'Suppression par windows API
-            B = (Me.WritePrivateProfileString(Section, Key, Nothing, mvarName) <> 0)
+            B = (WritePrivateProfileString(Section, Key, Nothing, mvarName) <> 0)
         End If
 
         Return B
@@ -416,7 +416,7 @@ Public Class GConfig
             Next
         Else
             'Suppression par windows API
-            B = (Me.WritePrivateProfileString(Section, Nothing, Nothing, Me.mvarName) <> 0)
+            B = (WritePrivateProfileString(Section, Nothing, Nothing, Me.mvarName) <> 0)
         End If
 
         Return B
@@ -455,7 +455,7 @@ Public Class GConfig
                 ' When the key is missing, the system copies DefaultValue, so a non-empty default
                 ' counts as success here. A key present with an empty value returns 0 and counts
                 ' as failure.
-                success = (Me.GetPrivateProfileString(Section, Key, DefaultValue, Value, Len(Value), Me.mvarName) > 0)
+                success = (GetPrivateProfileString(Section, Key, DefaultValue, Value, Len(Value), Me.mvarName) > 0)
                 If success Then
                     ' The text is cut at the first null the system wrote after it.
                     Value = Microsoft.VisualBasic.Left(Value, Microsoft.VisualBasic.InStr(Value, Chr(0)) - 1)
@@ -511,7 +511,7 @@ Public Class GConfig
                 ' This follows the same rules as ReadString, with a 2048-character buffer for
                 ' longer values.
                 Value = New String(Char.MinValue, 2048)
-                success = (Me.GetPrivateProfileString(Section, Key, DefaultValue, Value, Len(Value), Me.mvarName) > 0)
+                success = (GetPrivateProfileString(Section, Key, DefaultValue, Value, Len(Value), Me.mvarName) > 0)
                 If success Then
                     Value = Microsoft.VisualBasic.Left(Value, Microsoft.VisualBasic.InStr(Value, Chr(0)) - 1)
                 End If
@@ -1004,7 +1004,7 @@ Public Class GConfig
 
             s = s & Chr(0)
 
-            Return (Me.WritePrivateProfileSection(Section, s, Me.mvarName) <> 0)
+            Return (WritePrivateProfileSection(Section, s, Me.mvarName) <> 0)
         End If
     End Function
 

@@ -79,8 +79,7 @@ Public Class GLogFile
 
 
   Public Function SkipLine() As Boolean
-    Dim bRet As Boolean = Log("")
-    Return bRet
+    Return Log("")
   End Function
 
   Public Sub CloseLog()

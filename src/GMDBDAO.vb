@@ -416,12 +416,12 @@ L0:
         If SizeRem > 0 Then
             ReDim Bytes(SizeRem - 1)
             FileGet(FichID, Bytes)
-            f.AppendChunk((Bytes))
+            f.AppendChunk(Bytes)
         End If
         ReDim Bytes(16384 - 1)
         For i = 1 To SizeChunk
             FileGet(FichID, Bytes)
-            f.AppendChunk((Bytes))
+            f.AppendChunk(Bytes)
         Next
         FileClose(FichID)
         Return True

@@ -60,6 +60,6 @@ Public Class GTicketCodeUsage
 
     Public Overrides Function ToString() As String
         ' Code and usage are not separated: "01", "ABC", 12 gives "01-ABC12".
-        Return CompanyCode & "-" & Code & CInt(Usage)
+        Return CompanyCode & "-" & Code & Usage
     End Function
 End Class
