@@ -40,7 +40,7 @@ Module GGlobal
     ''' Free bytes are sectors per cluster × bytes per sector × free clusters, e.g. 8 × 512 × 1000 =
     ''' 4,096,000. Multiply as Long, because Integer overflows past 2,147,483,647.
     ''' </summary>
-    Declare Function GetDiskFreeSpace Lib "kernel32" Alias "GetDiskFreeSpaceA" (ByVal lpRootPathName As String, ByRef lpSectorsPerCluster As Integer, ByRef lpBytesPerSector As Integer, ByRef lpNumberOfFreeClusters As Integer, ByRef lpTtoalNumberOfClusters As Integer) As Integer
+    Declare Function GetDiskFreeSpace Lib "kernel32" Alias "GetDiskFreeSpaceA" (ByVal lpRootPathName As String, ByRef lpSectorsPerCluster As Integer, ByRef lpBytesPerSector As Integer, ByRef lpNumberOfFreeClusters As Integer, ByRef lpTotalNumberOfClusters As Integer) As Integer
 
     Public Const HH_DISPLAY_TOPIC As Short = 0
     Public Const HH_SET_WIN_TYPE As Short = 4

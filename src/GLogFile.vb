@@ -38,9 +38,9 @@ Public Class GLogFile
 
     Me.m_bKeepOpen = bKeepOpen
     Me.m_strFileName = strFileName
-    Dim strDrive As String = Nothing
+    Dim strFile As String = Nothing
     Dim strPath As String = Nothing
-    MCopy.AnalyzePath(strFileName, strPath, strDrive)
+    MCopy.AnalyzePath(strFileName, strPath, strFile)
     ' Only the folder is created here; the file is created on the first Log call.
     Return GBI.MakePath(strPath, True)
   End Function

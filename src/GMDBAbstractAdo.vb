@@ -154,7 +154,7 @@ Public MustInherit Class GMDBAbstractAdo
         ' Static is kept per instance. True means the next failure may still force a collection
         ' and try once more, and False means that retry is already running. It is set back to True
         ' on success and after the second failure, so every call gets one retry.
-        Static BeginTransationFail As Boolean = True
+        Static BeginTransactionFail As Boolean = True
 
         ' Transactions do not nest. A transaction still open is committed before a new one starts;
         ' if that commit fails, it is reported, the transaction is dropped and no new one starts.
@@ -174,7 +174,7 @@ Public MustInherit Class GMDBAbstractAdo
         'try begin transaction
         Try
             myTransaction = myConnection.BeginTransaction(myIsolationLevel)
-            BeginTransationFail = True
+            BeginTransactionFail = True
 
             ' finally work
 
@@ -185,18 +185,18 @@ Public MustInherit Class GMDBAbstractAdo
             GBI.Error.Init(MMessage, GError.EDatabaseMessage.EDatabase, 10, GDeclaration.EErrorLevel.EELFATAL, Me.GetType.Name, "BeginTransaction", "", iOper.Message, 10, "")
             Return False
         Catch exp As Exception
-            If BeginTransationFail Then
+            If BeginTransactionFail Then
                 System.GC.Collect()
                 System.GC.WaitForPendingFinalizers()
 
-                BeginTransationFail = False
+                BeginTransactionFail = False
 
                 ' The single retry runs after a full collection and finalizers. The flag, now
                 ' False, makes a second failure report and return False instead of recursing
                 ' again.
                 Return Me.BeginTransaction
             Else
-                BeginTransationFail = True
+                BeginTransactionFail = True
             End If
             OnTraceError(System.Reflection.MethodBase.GetCurrentMethod.Name, exp, "", DateTime.Now)
             GBI.Error.InitWithString(exp.Message, GDeclaration.EErrorLevel.EELFATAL, Me.GetType.Name, System.Reflection.MethodBase.GetCurrentMethod.Name, "", "", 0, "")

@@ -26,7 +26,7 @@ Public Class GZip
         EUnZMError_49
         EUnZMMVFirstDisk
         EUnZMVDiskOfDisk
-        EUnZMDiskKull
+        EUnZMDiskFull
     End Enum
 
     ''' <summary>
@@ -275,7 +275,7 @@ Public Class GZip
                         sz1 = GGlobal.MMessage.FindMessage(EGBDomain.EGBDGUnZip, EUnZipMessage.EUnZMVDiskOfDisk)
                         rc = 0
                     Case IDS_UNZIPERROR_50
-                        sz1 = GGlobal.MMessage.FindMessage(EGBDomain.EGBDGUnZip, EUnZipMessage.EUnZMDiskKull)
+                        sz1 = GGlobal.MMessage.FindMessage(EGBDomain.EGBDGUnZip, EUnZipMessage.EUnZMDiskFull)
                         rc = 0
                     Case IDS_UNMVWIPEERROR, IDS_UNMVBADFIRSTDISK, IDS_DYN_UNRESPONSE, IDS_OVERWRITE
                         'keep the default message
