@@ -209,7 +209,7 @@ Public Class GGBasic
             IO.File.Delete(compacted)
             Return True
         Catch ex As Exception
-            [Error].Init(MMessage, Error_Class.EGDBErrors, 15, GDeclaration.EErrorLevel.EELFATAL, "GGBasic", "CompactDatabase", DBPath, ex.Message)
+            [Error].Init(MMessage, Error_Class.EGDBErrors, GMDBDAO.ELabel.ERepairFailed, GDeclaration.EErrorLevel.EELFATAL, "GGBasic", "CompactDatabase", DBPath, ex.Message)
             Return False
         End Try
     End Function

@@ -11,7 +11,7 @@ Public Class GMDBDAO
         OnlyWhenMainFieldIsNotNull
     End Enum
 
-    Private Enum ELabel
+    Friend Enum ELabel
         EInit = 0
         EBeginTransaction = 1
         EExecuteQueryWithResult = 2
